@@ -1,0 +1,90 @@
+''' <summary>
+''' One song parsed from a lyric text file. The score file is shared by every song in the same
+''' folder.
+''' </summary>
+Public Class KaraokeSong
+    Public SongName As String
+    Public MusicFile As String
+    Public TxtFile As String
+    Public HighScoreFile As String
+    Public CoverFile As String
+    Public Artist As String
+    Public Movie As String
+
+    Public HighScores As New List(Of HighScore)
+
+    ''' <summary>
+    ''' This text is what the song list shows, sorts by and filters on.
+    ''' </summary>
+    Public Overrides Function toString() As String
+        Dim retStr = Artist & " - " & SongName
+        Return retStr
+    End Function
+
+    ''' <summary>
+    ''' Returns False when there is no score file, leaving both the score list and the dashboard
+    ''' list empty.
+    ''' </summary>
+    Public Function loadScores() As Boolean
+        HighScores.Clear()
+        KaraokeDashboard.HighScoresList.Items.Clear()
+        If Not IO.File.Exists(HighScoreFile) Then Return False
+        ' Each line is the name and the score separated by a backtick, such as "Ann`900".
+        Dim lines() As String = IO.File.ReadAllLines(HighScoreFile)
+        For Each line As String In lines
+            Dim tokens() As String = line.Split("`".toCharArray)
+            Dim hs As New HighScore
+            hs.name = tokens(0)
+            hs.score = val(tokens(1))
+            HighScores.Add(hs)
+        Next
+
+        updateScores(KaraokeDashboard.HighScoresList)
+
+        Return True
+    End Function
+
+    Public Function saveScores() As Boolean
+        ' Sorts highest first (see HighScore.CompareTo), then rewrites the whole file.
+        HighScores.Sort()
+        updateScores(KaraokeDashboard.HighScoresList)
+       
+        Dim f As New IO.StreamWriter(HighScoreFile, False)
+        For Each hs As HighScore In HighScores
+            f.WriteLine(hs.name & "`" & hs.score.ToString)
+        Next
+        f.close()
+    End Function
+
+    Private Sub updateScores(ByRef list As ListBox)
+        list.Items.Clear()
+        For Each hs As HighScore In HighScores
+            list.Items.Add(hs.Name & ": " & hs.Score.ToString())
+        Next
+    End Sub
+End Class
+
+
+Public Class HighScore
+    Implements IComparable
+
+    Public Name As String
+    Public Score As Integer
+
+    ''' <summary>
+    ''' The higher score sorts first, so 900 comes before 800. Nothing compares equal.
+    ''' </summary>
+    Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
+        If obj Is Nothing Then
+            Return 0
+        End If
+
+        If obj.Score > score Then
+            Return 1
+        ElseIf obj.Score < score Then
+           Return -1
+        End If
+
+        Return 0
+    End Function
+End Class
