@@ -37,6 +37,14 @@ Public Class KaraokeDashboard
         Next
     End Sub
 
+    Private Sub UpdateLocation(ByRef location As Point, ByVal i As Integer)
+        location = New Point(Locations(i).X * WidthScale, Locations(i).Y * HeightScale)
+    End Sub
+
+    Private Sub UpdateSize(ByRef size As Size, ByVal i As Integer)
+        size = New Size(Sizes(i).Width * WidthScale, Sizes(i).Height * HeightScale)
+    End Sub
+
     Private Sub KaraokeDashboard_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Owner = MainForm
         ' The main form and its timer stay disabled while this form is open. FormClosing turns

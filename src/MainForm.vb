@@ -197,7 +197,7 @@ Partial Public Class MainForm
 
 
     'WMP
-    Private WithEvents Player As WindowsMediaPlayer
+    Friend WithEvents Player As WindowsMediaPlayer
 
 
     'Midi timing

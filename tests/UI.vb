@@ -1,0 +1,158 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs each test body on one UI thread with a message loop, answers the program's modal dialogs,
+''' raises its key and mouse events the way Windows Forms does, and makes test files.
+''' </summary>
+Public Module UI
+    Private host As Form
+    Public LastMessage As String
+
+    Public Sub Run(ByVal body As Action)
+        If host Is Nothing Then
+            Dim ready As New ManualResetEvent(False)
+            Dim thread As New Thread(Sub()
+                                         host = New Form
+                                         Dim handle As IntPtr = host.Handle
+                                         ready.Set()
+                                         Application.Run()
+                                     End Sub)
+            thread.SetApartmentState(ApartmentState.STA)
+            thread.IsBackground = True
+            thread.Start()
+            ready.WaitOne()
+        End If
+        Dim failure As Exception = Nothing
+        host.Invoke(Sub()
+                        Try
+                            body()
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                    End Sub)
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    ''' <summary>A new main window, as the program opens it, with options.dat kept or removed.</summary>
+    Public Function Fresh(Optional ByVal keepOptions As Boolean = False) As SongEasy.MainForm
+        If Not keepOptions Then File.Delete(Path.Combine(Application.StartupPath, "options.dat"))
+        SongEasy.My.MyProject.Forms.MainForm = Nothing
+        Dim form As SongEasy.MainForm = SongEasy.My.MyProject.Forms.MainForm
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    ''' <summary>Pumps messages until the condition holds or the time runs out.</summary>
+    Public Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Double = 10) As Boolean
+        Dim until As Date = Date.Now.AddSeconds(seconds)
+        Do Until condition()
+            If Date.Now > until Then Return False
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>Once a modal dialog opens, keeps its message in LastMessage and hands it to answer.</summary>
+    Public Sub WhenDialog(ByVal answer As Action(Of Form))
+        Dim timer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                       If f.Modal AndAlso f.Visible Then
+                                           timer.Stop()
+                                           Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                           LastMessage = If(text Is Nothing, f.Text, CStr(text.GetValue(f)))
+                                           answer(f)
+                                           Return
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>Answers the next dialog with the button of that text.</summary>
+    Public Sub Answer(ByVal button As String)
+        WhenDialog(Sub(f) Find(Of Button)(f, Function(b) b.Text = button).PerformClick())
+    End Sub
+
+    ''' <summary>Answers the next dialog by typing text into its box and pressing its button.</summary>
+    Public Sub Answer(ByVal button As String, ByVal text As String)
+        WhenDialog(Sub(f)
+                       Dim box As Control = Find(Of TextBox)(f, Function(t) True)
+                       If box Is Nothing Then box = Find(Of ComboBox)(f, Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "")
+                       box.Text = text
+                       Find(Of Button)(f, Function(b) b.Text = button).PerformClick()
+                   End Sub)
+    End Sub
+
+    Public Function Find(Of T As Control)(ByVal parent As Control, ByVal match As Func(Of T, Boolean)) As T
+        For Each child As Control In parent.Controls
+            If TypeOf child Is T AndAlso match(DirectCast(child, T)) Then Return DirectCast(child, T)
+            Dim inner As T = Find(child, match)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Calls a protected On... event raiser of a control, as Windows Forms does.</summary>
+    Public Sub Raise(ByVal control As Control, ByVal name As String, ByVal e As EventArgs)
+        Dim method As MethodInfo = GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
+        method.Invoke(control, {e})
+    End Sub
+
+    ''' <summary>Pauses the player at that song position, so that the next key lands exactly there.</summary>
+    Public Sub At(ByVal form As SongEasy.MainForm, ByVal seconds As Double)
+        form.Player.controls.pause()
+        form.Player.controls.currentPosition = seconds
+    End Sub
+
+    Public Sub Hold(ByVal form As SongEasy.MainForm, ByVal key As Keys, ByVal down As Double, ByVal up As Double)
+        At(form, down)
+        Raise(form, "OnKeyDown", New KeyEventArgs(key))
+        At(form, up)
+        Raise(form, "OnKeyUp", New KeyEventArgs(key))
+    End Sub
+
+    Public Sub Tap(ByVal form As SongEasy.MainForm, ByVal key As Char, ByVal seconds As Double)
+        At(form, seconds)
+        Raise(form, "OnKeyPress", New KeyPressEventArgs(key))
+    End Sub
+
+    Public Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "songeasy-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ''' <summary>Writes a 16-bit mono WAV file holding a sine of that frequency (0 for silence).</summary>
+    Public Function MakeWav(ByVal file As String, ByVal seconds As Double, Optional ByVal frequency As Double = 0, Optional ByVal rate As Integer = 8000) As String
+        Dim count As Integer = CInt(seconds * rate)
+        Using w As New BinaryWriter(IO.File.Create(file))
+            w.Write(Text.Encoding.ASCII.GetBytes("RIFF")) : w.Write(36 + count * 2)
+            w.Write(Text.Encoding.ASCII.GetBytes("WAVEfmt ")) : w.Write(16) : w.Write(CShort(1)) : w.Write(CShort(1))
+            w.Write(rate) : w.Write(rate * 2) : w.Write(CShort(2)) : w.Write(CShort(16))
+            w.Write(Text.Encoding.ASCII.GetBytes("data")) : w.Write(count * 2)
+            For i As Integer = 0 To count - 1
+                w.Write(CShort(16000 * Math.Sin(2 * Math.PI * frequency * i / rate)))
+            Next
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>Writes a Standard MIDI File (format 1, 480 ticks a quarter) from each track's raw events.</summary>
+    Public Function MakeMidi(ByVal file As String, ParamArray tracks As Byte()()) As String
+        Using w As New BinaryWriter(IO.File.Create(file))
+            w.Write(New Byte() {&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, 1, 0, CByte(tracks.Length), 1, &HE0})
+            For Each track As Byte() In tracks
+                w.Write(New Byte() {&H4D, &H54, &H72, &H6B, 0, 0, CByte(track.Length \ 256), CByte(track.Length Mod 256)})
+                w.Write(track)
+            Next
+        End Using
+        Return file
+    End Function
+End Module
