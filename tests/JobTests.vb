@@ -16,6 +16,12 @@ Public Class JobTests
                    Assert.False(f.UseGoldNotes.Checked)
                    Assert.True(f.KeepDashes.Checked)
                End Sub)
+        ' The program itself, started as the README starts it, opens the same window.
+        Dim program As Process = Process.Start("mono", """" & Path.Combine(Application.StartupPath, "SongEasy.exe") & """")
+        Dim search As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool search --sync --name ""SongEasy v4.4""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        search.WaitForExit()
+        program.Kill()
+        Assert.Equal(0, search.ExitCode)
     End Sub
 
 End Class
