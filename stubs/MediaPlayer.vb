@@ -54,13 +54,16 @@ Namespace WMPLib
         Friend Function Position() As Double
             If state <> WMPPlayState.wmppsPlaying Then Return startPosition
             Dim now As Double = startPosition + clock.Elapsed.TotalSeconds * settings.rate
-            If now < _currentMedia.duration Then Return now
-            SetState(WMPPlayState.wmppsStopped, 0)
-            Return 0
+            SetState(state, now)
+            Return startPosition
         End Function
 
         Friend Sub SetState(ByVal newState As WMPPlayState, ByVal newPosition As Double)
             If newState = WMPPlayState.wmppsPlaying AndAlso _currentMedia Is Nothing Then Return
+            If _currentMedia IsNot Nothing AndAlso newPosition >= _currentMedia.duration Then
+                newState = WMPPlayState.wmppsStopped
+                newPosition = 0
+            End If
             state = newState
             startPosition = newPosition
             clock.Restart()

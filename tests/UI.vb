@@ -27,13 +27,23 @@ Public Module UI
             ready.WaitOne()
         End If
         Dim failure As Exception = Nothing
-        host.Invoke(Sub()
-                        Try
-                            body()
-                        Catch ex As Exception
-                            failure = ex
-                        End Try
-                    End Sub)
+        Dim done As IAsyncResult = host.BeginInvoke(Sub()
+                                                        Try
+                                                            body()
+                                                        Catch ex As Exception
+                                                            failure = ex
+                                                        End Try
+                                                    End Sub)
+        If Not done.AsyncWaitHandle.WaitOne(60000) Then
+            ' A dialog nobody answered: close every open dialog so that later tests can run.
+            host.BeginInvoke(Sub()
+                                 For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                     If f.Modal Then f.Close()
+                                 Next
+                             End Sub)
+            done.AsyncWaitHandle.WaitOne(10000)
+            Throw New TimeoutException("The test was still running after 60 s: " & LastMessage)
+        End If
         If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
     End Sub
 
@@ -43,6 +53,7 @@ Public Module UI
         SongEasy.My.MyProject.Forms.MainForm = Nothing
         Dim form As SongEasy.MainForm = SongEasy.My.MyProject.Forms.MainForm
         form.Show()
+        form.Activate()
         Application.DoEvents()
         Return form
     End Function
@@ -77,14 +88,17 @@ Public Module UI
 
     ''' <summary>Answers the next dialog with the button of that text.</summary>
     Public Sub Answer(ByVal button As String)
-        WhenDialog(Sub(f) Find(Of Button)(f, Function(b) b.Text = button).PerformClick())
+        WhenDialog(Sub(f)
+                       Dim b As Button = Find(Of Button)(f, Function(c) c.Text = button)
+                       If b Is Nothing Then LastMessage = "No " & button & " in " & LastMessage : f.Close() Else b.PerformClick()
+                   End Sub)
     End Sub
 
     ''' <summary>Answers the next dialog by typing text into its box and pressing its button.</summary>
     Public Sub Answer(ByVal button As String, ByVal text As String)
         WhenDialog(Sub(f)
-                       Dim box As Control = Find(Of TextBox)(f, Function(t) True)
-                       If box Is Nothing Then box = Find(Of ComboBox)(f, Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "")
+                       Dim box As Control = Find(Of ComboBox)(f, Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+                       If box Is Nothing Then box = Find(Of TextBox)(f, Function(t) True)
                        box.Text = text
                        Find(Of Button)(f, Function(b) b.Text = button).PerformClick()
                    End Sub)
@@ -154,5 +168,31 @@ Public Module UI
             Next
         End Using
         Return file
+    End Function
+End Module
+
+Public Module Songs
+    ''' <summary>A new main window with a new Songs directory and a song picked, both through their dialogs.</summary>
+    Public Function Prepare(Optional ByVal seconds As Double = 20, Optional ByVal frequency As Double = 0) As SongEasy.MainForm
+        Dim f As SongEasy.MainForm = Fresh()
+        f.SongsDirectory = NewFolder()
+        Answer("OK")
+        f.SetSongDirButton.PerformClick()
+        Dim song As String = MakeWav(Path.Combine(NewFolder(), "My Song.wav"), seconds, frequency)
+        Answer("Open", song)
+        f.PickSongButton.PerformClick()
+        Return f
+    End Function
+
+    Public Sub SetClipboard(ByVal text As String)
+        Dim xclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True})
+        xclip.StandardInput.Write(text)
+        xclip.StandardInput.Close()
+        xclip.WaitForExit()
+    End Sub
+
+    ''' <summary>The folder where the program saves the picked song's project.</summary>
+    Public Function Project(ByVal f As SongEasy.MainForm) As String
+        Return Path.Combine(f.SongsDirectory, "SongEasy Songs", "My Song")
     End Function
 End Module
