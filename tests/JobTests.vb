@@ -83,6 +83,7 @@ Public Class JobTests
                    ' A left click in the middle of the bar seeks to the middle of the song.
                    Cursor.Position = New Point(f.Location.X + 3 + f.SongProgress.Left + f.SongProgress.Width \ 2, f.Location.Y + 300)
                    Raise(f.SongProgress, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+                   Cursor.Position = Point.Empty
                    Assert.InRange(f.Player.controls.currentPosition, 9.5, 10.5)
                    Assert.True(WaitFor(Function() f.Player.playState = WMPLib.WMPPlayState.wmppsPlaying))
                    ' Another button pauses, and again resumes.
@@ -109,6 +110,123 @@ Public Class JobTests
                    Assert.Equal("-.2", f.firstBeat.Text)
                    Tap(f, "f"c, 10.3)
                    Assert.Equal("-.3", f.firstBeat.Text)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MediaFields_AreWrittenIntoSavedFilesAndCopied()
+        UI.Run(Sub()
+                   Dim f = Prepare()
+                   Dim media As String = NewFolder()
+                   Dim background As String = Path.Combine(media, "bg.png")
+                   Dim cover As String = Path.Combine(media, "cover.png")
+                   Dim video As String = Path.Combine(media, "clip.avi")
+                   Using image As New Bitmap(4, 4)
+                       image.Save(background)
+                       image.Save(cover)
+                   End Using
+                   File.WriteAllText(video, "video")
+                   Answer("Open", background)
+                   f.BrowseBI.PerformClick()
+                   Answer("Open", cover)
+                   f.BrowseCI.PerformClick()
+                   Answer("Open", video)
+                   f.BrowseBV.PerformClick()
+                   f.VideoGap.Text = "1.5"
+                   LoadLyrics(f, "la")
+                   Hold(f, Keys.L, 1, 1.5)
+                   Answer("OK")
+                   f.SaveUSButton.PerformClick()
+                   f.TabControl1.SelectedTab = f.StepManiaTab
+                   Hold(f, Keys.W, 1, 1.2)
+                   Answer("No")
+                   f.SaveSM.PerformClick()
+                   Dim txt As String() = File.ReadAllLines(Path.Combine(Project(f), "My Song.txt"))
+                   Assert.Contains("#COVER:cover.png", txt)
+                   Assert.Contains("#BACKGROUND:bg.png", txt)
+                   Assert.Contains("#VIDEO:clip.avi", txt)
+                   Assert.Contains("#VIDEOGAP:1.5", txt)
+                   Dim sm As String() = File.ReadAllLines(Path.Combine(Project(f), "My Song.sm"))
+                   Assert.Contains("#BANNER:cover.png;", sm)
+                   Assert.Contains("#BACKGROUND:clip.avi;", sm)
+                   For Each name As String In {"bg.png", "cover.png", "clip.avi", "My Song.wav"}
+                       Assert.True(File.Exists(Path.Combine(Project(f), name)), name)
+                   Next
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Lyrics_HoldLPerWordWritesNotesWithPageBreaks_XUndoes_SaveWritesTxt()
+        UI.Run(Sub()
+                   Dim f = Prepare()
+                   LoadLyrics(f, "Hel-lo" & vbCrLf & "world!")
+                   Assert.Equal("3 words loaded.", f.LoadedWords.Text)
+                   Hold(f, Keys.L, 1, 1.5)
+                   Hold(f, Keys.L, 1.5, 2)
+                   Hold(f, Keys.L, 3, 3.5)
+                   Dim notes As String = ": 16 8 64 Hel" & vbCrLf & ": 24 8 64 lo " & vbCrLf & "- 33" & vbCrLf & ": 48 8 64 world " & vbCrLf
+                   Assert.Equal(notes, f.OutputBox.Text)
+                   Tap(f, "x"c, 3.6)
+                   Assert.Equal(": 16 8 64 Hel" & vbCrLf & ": 24 8 64 lo " & vbCrLf, f.OutputBox.Text)
+                   Assert.StartsWith("Word: world", f.CurrentWord.Text)
+                   Hold(f, Keys.L, 3, 3.5)
+                   Assert.Equal(notes, f.OutputBox.Text)
+                   Answer("OK")
+                   f.SaveUSButton.PerformClick()
+                   Assert.Equal("#TITLE:My Song|#ARTIST:My Song|#LANGUAGE:English|#MP3:My Song.wav|#BPM:240|#GAP:0|" & notes.Replace(vbCrLf, "|") & "E",
+                                File.ReadAllText(Path.Combine(Project(f), "My Song.txt")).Replace(vbCrLf, "|").Replace(vbLf, "|"))
+                   Assert.True(File.Exists(Path.Combine(Project(f), "My Song.wav")))
+                   f.ClearButton.PerformClick()
+                   Assert.Equal("", f.OutputBox.Text)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StepMania_WSADPlaceArrows_CUndoes_SaveWritesThreeChartsAndDeletesCache()
+        UI.Run(Sub()
+                   Dim f = Prepare()
+                   Ready(f, f.StepManiaTab)
+                   Hold(f, Keys.W, 1, 1.2)
+                   Hold(f, Keys.A, 2, 3)
+                   Hold(f, Keys.S, 3, 3.1)
+                   Tap(f, "c"c, 3.2)
+                   Hold(f, Keys.D, 3.5, 3.6)
+                   Assert.Equal("+ Up 1 4 4|+ Left 2 8 12|+ Right 1 14 14|", f.SMOut.Text.Replace(vbCrLf, "|"))
+                   Dim cache As String = Directory.CreateDirectory(Path.Combine(f.SongsDirectory, "..", "Cache")).FullName
+                   Answer("Yes")
+                   f.SaveSM.PerformClick()
+                   Assert.False(Directory.Exists(cache))
+                   Dim sm As String() = File.ReadAllLines(Path.Combine(Project(f), "My Song.sm"))
+                   Assert.Contains("#BPMS:0=120;", sm)
+                   Dim charts As New List(Of String)
+                   For i As Integer = 0 To sm.Length - 1
+                       If sm(i).StartsWith("   ") AndAlso sm(i).EndsWith("m:") OrElse sm(i).EndsWith("y:") OrElse sm(i).EndsWith("r:") Then
+                           charts.Add(sm(i).Trim() & String.Join("", sm.Skip(i + 3).Take(18)))
+                       End If
+                   Next
+                   Dim medium As String = String.Join("", {"0000", "0000", "0000", "0000", "0010", "0000", "0000", "0000", ",", "2000", "0000", "0000", "0000", "3000", "0000", "0001", "0000", ","})
+                   Assert.Equal("medium:" & medium & " easy:" & medium & " beginner:" & medium.Replace("2000", "0000").Replace("3000", "0000"), String.Join(" ", charts))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LoadSM_ReadsMediumChartBpmOffsetBackgroundAndBanner()
+        UI.Run(Sub()
+                   Dim f = Prepare()
+                   Directory.CreateDirectory(Project(f))
+                   File.WriteAllLines(Path.Combine(Project(f), "My Song.sm"), {"#TITLE:My Song;", "#BANNER:cover.png;", "#BACKGROUND:bg.png;", "#BPMS:0=120;", "#OFFSET:-.25;",
+                                      "#NOTES:", "   dance-single:", "   Standard:", "   medium:", "   6:", "   0.300,0.300,0.300,0.300,0.300:",
+                                      "1000", "0000", "0200", "0000", "0300", "0000", "0001", "0000", ";"})
+                   f.TabControl1.SelectedTab = f.StepManiaTab
+                   Answer("OK")
+                   f.LoadStepsButton.PerformClick()
+                   Assert.Equal("3 steps loaded. Basic tab updated.", LastMessage)
+                   Assert.Equal("120", f.BPM.Text)
+                   Assert.Equal("-.25", f.firstBeat.Text)
+                   Assert.Equal(Project(f) & "/bg.png", f.BackgroundPic.Text)
+                   Assert.Equal(Project(f) & "/cover.png", f.CoverPic.Text)
+                   Assert.Equal("+ Left 1 0 0|+ Down 2 2 4|+ Right 1 6 6|", f.SMOut.Text.Replace(vbCrLf, "|"))
+                   Assert.Equal("0300", f.AllArrows(4))
                End Sub)
     End Sub
 

@@ -11,6 +11,7 @@ Imports System.Threading
 Public Module UI
     Private host As Form
     Public LastMessage As String
+    Private ReadOnly pending As New List(Of Windows.Forms.Timer)
 
     Public Sub Run(ByVal body As Action)
         If host Is Nothing Then
@@ -30,19 +31,26 @@ Public Module UI
         Dim done As IAsyncResult = host.BeginInvoke(Sub()
                                                         Try
                                                             body()
+                                                            If pending.Count > 0 Then Throw New InvalidOperationException("A dialog the test answered did not open")
                                                         Catch ex As Exception
                                                             failure = ex
                                                         End Try
+                                                        For Each timer As Windows.Forms.Timer In pending
+                                                            timer.Dispose()
+                                                        Next
+                                                        pending.Clear()
                                                     End Sub)
         If Not done.AsyncWaitHandle.WaitOne(60000) Then
             ' A dialog nobody answered: close every open dialog so that later tests can run.
+            Dim open As String = ""
             host.BeginInvoke(Sub()
                                  For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                     open &= f.GetType().Name & " '" & f.Text & "' " & f.Modal & "; "
                                      If f.Modal Then f.Close()
                                  Next
                              End Sub)
             done.AsyncWaitHandle.WaitOne(10000)
-            Throw New TimeoutException("The test was still running after 60 s: " & LastMessage)
+            Throw New TimeoutException("The test was still running after 60 s: " & LastMessage & " / " & open)
         End If
         If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
     End Sub
@@ -72,10 +80,15 @@ Public Module UI
     ''' <summary>Once a modal dialog opens, keeps its message in LastMessage and hands it to answer.</summary>
     Public Sub WhenDialog(ByVal answer As Action(Of Form))
         Dim timer As New Windows.Forms.Timer With {.Interval = 50}
+        pending.Add(timer)
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                       If f.Modal AndAlso f.Visible Then
+                                       If f.Modal AndAlso f.Tag Is Nothing Then f.Tag = Date.Now.AddSeconds(0.5)
+                                       ' Answered once it has been open a while: Mono's file dialog hangs when it
+                                       ' is closed while still making thumbnails of the folder's pictures.
+                                       If f.Modal AndAlso f.Visible AndAlso f.Tag IsNot Nothing AndAlso Date.Now > CDate(f.Tag) Then
                                            timer.Stop()
+                                           pending.Remove(timer)
                                            Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                            LastMessage = If(text Is Nothing, f.Text, CStr(text.GetValue(f)))
                                            answer(f)
@@ -175,7 +188,7 @@ Public Module Songs
     ''' <summary>A new main window with a new Songs directory and a song picked, both through their dialogs.</summary>
     Public Function Prepare(Optional ByVal seconds As Double = 20, Optional ByVal frequency As Double = 0) As SongEasy.MainForm
         Dim f As SongEasy.MainForm = Fresh()
-        f.SongsDirectory = NewFolder()
+        f.SongsDirectory = Directory.CreateDirectory(Path.Combine(NewFolder(), "Songs")).FullName
         Answer("OK")
         f.SetSongDirButton.PerformClick()
         Dim song As String = MakeWav(Path.Combine(NewFolder(), "My Song.wav"), seconds, frequency)
@@ -183,6 +196,22 @@ Public Module Songs
         f.PickSongButton.PerformClick()
         Return f
     End Function
+
+    ''' <summary>Sets BPM 120 and First Beat 0, the tab, and plays the song (then paused by each key).</summary>
+    Public Sub Ready(ByVal f As SongEasy.MainForm, ByVal tab As TabPage)
+        f.BPM.Text = "120"
+        f.firstBeat.Text = "0"
+        f.TabControl1.SelectedTab = tab
+        f.PlayButton.PerformClick()
+    End Sub
+
+    ''' <summary>Loads the lyrics from the clipboard with gold notes off, as the Lyrics tab does.</summary>
+    Public Sub LoadLyrics(ByVal f As SongEasy.MainForm, ByVal lyrics As String)
+        Ready(f, f.UltraStarTab)
+        f.UseGoldNotes.Checked = False
+        SetClipboard(lyrics)
+        f.LoadLyricsButton.PerformClick()
+    End Sub
 
     Public Sub SetClipboard(ByVal text As String)
         Dim xclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True})
