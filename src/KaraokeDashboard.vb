@@ -38,10 +38,13 @@ Public Class KaraokeDashboard
     End Sub
 
     Private Sub UpdateLocation(ByRef location As Point, ByVal i As Integer)
+        ' Resize is raised while the designer code sizes the form, before Load captures the layout.
+        If Locations Is Nothing Then Return
         location = New Point(Locations(i).X * WidthScale, Locations(i).Y * HeightScale)
     End Sub
 
     Private Sub UpdateSize(ByRef size As Size, ByVal i As Integer)
+        If Sizes Is Nothing Then Return
         size = New Size(Sizes(i).Width * WidthScale, Sizes(i).Height * HeightScale)
     End Sub
 

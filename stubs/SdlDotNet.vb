@@ -103,18 +103,25 @@ Namespace SdlDotNet.Graphics
     End Class
 
     Public Class Font
-        Private ReadOnly fonts As New PrivateFontCollection
+        Private ReadOnly family As String
         Private ReadOnly size As Integer
 
+        ''' <summary>
+        ''' Reads the family name from the .ttf file. The face itself is taken from the installed
+        ''' fonts by that name: libgdiplus cannot draw with a private font collection's families.
+        ''' </summary>
         Public Sub New(ByVal fileName As String, ByVal pointSize As Integer)
-            fonts.AddFontFile(fileName)
+            Using fonts As New PrivateFontCollection
+                fonts.AddFontFile(fileName)
+                family = fonts.Families(0).Name
+            End Using
             size = Math.Max(1, pointSize)
         End Sub
 
         Public Property Bold As Boolean
 
         Private Function Face() As Drawing.Font
-            Return New Drawing.Font(fonts.Families(0), size, If(Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
+            Return New Drawing.Font(family, size, If(Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
         End Function
 
         Public ReadOnly Property Height As Integer

@@ -230,4 +230,176 @@ Public Class JobTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub PitchFromMidi_TracksInstrumentsPlayBeginNRAndSave()
+        UI.Run(Sub()
+                   Dim f = Prepare()
+                   Dim txt As String = WriteProject(f, ": 16 8 64 one", ": 40 8 64 two", ": 60 4 64 three")
+                   f.TabControl1.SelectedTab = f.UltraStarPitchTab
+                   Answer("Open", VocalMidi())
+                   f.PickMIDIButton.PerformClick()
+                   Assert.Equal("MIDI loaded: 2 tracks.", f.MidiStatus.Text)
+                   Assert.Equal({"(unnamed track)", "Vocals"}, f.TrackList.Items.Cast(Of String))
+                   f.TrackList.SelectedIndex = 1
+                   Assert.Equal(2, f.InstrumentList.Items.Count)
+                   f.InstrumentList.SelectedIndex = 0
+                   f.PlayTrack.PerformClick()
+                   Assert.EndsWith("track.mid", f.Player.URL)
+                   Assert.Equal(WMPLib.WMPPlayState.wmppsPlaying, f.Player.playState)
+                   Assert.False(f.FastB.Enabled)
+                   f.PlayVocalEvents.PerformClick()
+                   Assert.EndsWith("vocal.mid", f.Player.URL)
+                   Assert.Equal(4, f.Player.currentMedia.duration, 2)
+                   f.BeginPitchRecording.PerformClick()
+                   Assert.Equal("Word: one", f.CurrentPitchWord.Text)
+                   Hold(f, Keys.N, 1.2, 1.8)
+                   Assert.Equal("Last Pitch Added: #16", f.LastNote.Text)
+                   Hold(f, Keys.N, 2.6, 2.9)
+                   ' R on the third word goes back to the second, replayed from a MIDI trimmed to 1.5 s before it.
+                   Tap(f, "r"c, 3.0)
+                   Assert.Equal("Word: two", f.CurrentPitchWord.Text)
+                   Assert.EndsWith("trimmed.mid", f.Player.URL)
+                   Assert.Equal(1.0, f.MidiTimeOffset, 3)
+                   Answer("OK")
+                   f.SavePitch.PerformClick()
+                   Assert.Equal({": 16 8 16 one", ": 40 8 19 two", ": 60 4 64 three"}, File.ReadAllLines(txt).Skip(5).Take(3))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PitchFromMicrophone_SavedTimingGathersCommonestPitchAndConfidence()
+        UI.Run(Sub()
+                   SingA()
+                   Dim f = Prepare()
+                   Dim txt As String = WriteProject(f, ": 4 8 64 la")
+                   f.TabControl1.SelectedTab = f.UltraStarPitchTab
+                   f.PitchMethod.SelectedIndex = 1
+                   Assert.True(f.MicPanel.Visible)
+                   f.BeginPitchRecording.PerformClick()
+                   Assert.Equal(WMPLib.WMPPlayState.wmppsPlaying, f.Player.playState)
+                   Assert.True(WaitFor(Function() f.CurrentPitchWord.Text = "No words remaining!"))
+                   Assert.Equal("Confidence: 100%", f.LastNote.Text)
+                   Answer("OK")
+                   f.SavePitch.PerformClick()
+                   Assert.Contains(": 4 8 9 la", File.ReadAllLines(txt))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ExistingProject_OpensTxtAndSmInTextEditor()
+        Dim editor As String = NewFolder()
+        File.WriteAllText(Path.Combine(editor, "notepad"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & editor & "/opened""" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(editor, "notepad") & """").WaitForExit()
+        Dim search As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", editor & ":" & search)
+        Try
+            UI.Run(Sub()
+                       Dim f = Prepare()
+                       Answer("OK")
+                       f.OpenFolder.PerformClick()
+                       Assert.Equal("Could not find any existing projects for this song.", LastMessage)
+                       Dim txt As String = WriteProject(f)
+                       File.WriteAllText(Path.ChangeExtension(txt, ".sm"), "")
+                       f.OpenExisting.PerformClick()
+                       Assert.True(WaitFor(Function() File.Exists(editor & "/opened") AndAlso File.ReadAllLines(editor & "/opened").Length = 2))
+                       Assert.Equal({txt, Path.ChangeExtension(txt, ".sm")}, File.ReadAllLines(editor & "/opened"))
+                   End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("PATH", search)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Karaoke_PlayCurrentSongScoresTheMicrophoneAndShowsScoreLifeGrade()
+        UI.Run(Sub()
+                   SingA()
+                   Dim f = Prepare(3)
+                   WriteProject(f, ": 8 8 9 la")
+                   f.TabControl1.SelectedTab = f.KaraokeTab
+                   Answer("OK")
+                   f.KaraokeButton.PerformClick()
+                   Assert.True(WaitFor(Function() Application.OpenForms.Cast(Of Form).Any(Function(w) w.Text = "SongEasy Karaoke")))
+                   Assert.False(f.SETimer.Enabled)
+                   Assert.True(WaitFor(Function() LastMessage.StartsWith("Score: "), 15), LastMessage)
+                   Assert.Matches("^Score: [1-9][0-9]*\s+Life: [0-9]+%\s+Grade: [A-F]+$", LastMessage)
+                   Assert.True(f.SETimer.Enabled)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub KaraokeDashboard_ListsFiltersImportsPreviewsSingsAndKeepsHighScores()
+        UI.Run(Sub()
+                   SingA()
+                   Dim f = Prepare(30)
+                   WriteProject(f, "#COVER:cover.png", ": 8 8 9 la")
+                   File.Copy(f.SongFile, Path.Combine(Project(f), "My Song.wav"))
+                   Using image As New Bitmap(4, 4)
+                       image.Save(Path.Combine(Project(f), "cover.png"))
+                   End Using
+                   File.WriteAllText(Path.Combine(Project(f), "se-scores.dat"), "Bob`300" & vbLf)
+                   Directory.CreateDirectory(Path.Combine(f.SongsDirectory, "Lost"))
+                   File.WriteAllLines(Path.Combine(f.SongsDirectory, "Lost", "Lost.txt"), {"#TITLE:Lost", "#MP3:missing.mp3"})
+                   f.TabControl1.SelectedTab = f.KaraokeTab
+                   f.StartKaraokeDashboard.PerformClick()
+                   Dim dashboard = SongEasy.My.MyProject.Forms.KaraokeDashboard
+                   Assert.False(f.Enabled)
+                   Assert.Equal({"Me - My Song"}, dashboard.SongList.Items.Cast(Of Object).Select(Function(s) s.ToString()))
+                   dashboard.SongsFilter.Text = "zz"
+                   Assert.Equal(0, dashboard.SongList.Items.Count)
+                   dashboard.SongsFilter.Text = "my s"
+                   Assert.Equal(1, dashboard.SongList.Items.Count)
+                   dashboard.ImportedDirectory = Path.Combine(f.SongsDirectory, "Lost")
+                   Answer("OK")
+                   dashboard.SetSongListDir.PerformClick()
+                   Assert.Equal(0, dashboard.SongList.Items.Count)
+                   dashboard.ImportedDirectory = f.SongsDirectory
+                   Answer("OK")
+                   dashboard.SetSongListDir.PerformClick()
+                   dashboard.SongList.SelectedIndex = 0
+                   Assert.NotNull(dashboard.CoverPicture.Image)
+                   Assert.Equal({"Bob: 300"}, dashboard.HighScoresList.Items.Cast(Of String))
+                   Assert.InRange(f.Player.controls.currentPosition, 25, 26)
+                   Raise(dashboard.SongList, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+                   Dim screen As Form = Application.OpenForms.Cast(Of Form).First(Function(w) w.Text = "SongEasy Karaoke")
+                   Assert.True(WaitFor(Function() f.getSongPos() > 1.5))
+                   WhenDialog(Sub(score)
+                                  Find(Of Button)(score, Function(b) b.Text = "OK").PerformClick()
+                                  Answer("OK", "Ann")
+                              End Sub)
+                   Raise(screen, "OnKeyDown", New KeyEventArgs(Keys.Q))
+                   Assert.True(WaitFor(Function() dashboard.HighScoresList.Items.Count = 2, 15))
+                   Dim scores As String() = File.ReadAllLines(Path.Combine(Project(f), "se-scores.dat"))
+                   Assert.StartsWith("Ann`", scores(0))
+                   Assert.Equal("Bob`300", scores(1))
+                   dashboard.Close()
+                   Assert.True(f.Enabled)
+                   Assert.True(f.SETimer.Enabled)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Options_AreSavedOnCloseAndReadBackAtStart()
+        UI.Run(Sub()
+                   Dim f = Prepare()
+                   Dim midi As String = VocalMidi()
+                   f.TabControl1.SelectedTab = f.UltraStarPitchTab
+                   Answer("Open", midi)
+                   f.PickMIDIButton.PerformClick()
+                   f.PitchMethod.SelectedIndex = 1
+                   f.RecThresh.Text = "12"
+                   f.UseGoldNotes.Checked = False
+                   f.KeepDashes.Checked = True
+                   Dim songs As String = f.SongsDirectory, song As String = f.SongFile
+                   f.Close()
+                   f = Fresh(keepOptions:=True)
+                   Assert.Equal({songs, midi, song, "12", "False", "True"}, File.ReadAllLines(Path.Combine(Application.StartupPath, "options.dat")))
+                   Assert.Equal(songs, f.SongsDirectory)
+                   Assert.Equal(midi, f.MIDIDir)
+                   Assert.Equal(song, f.MP3Dir)
+                   Assert.Equal("12", f.RecThresh.Text)
+                   Assert.False(f.UseGoldNotes.Checked)
+                   Assert.True(f.KeepDashes.Checked)
+               End Sub)
+    End Sub
+
 End Class

@@ -26,6 +26,8 @@ Public Module UI
             thread.IsBackground = True
             thread.Start()
             ready.WaitOne()
+            ' Under the test host the program's folder (Application.StartupPath) is the host's own.
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "arial.ttf"), Path.Combine(Application.StartupPath, "arial.ttf"), True)
         End If
         Dim failure As Exception = Nothing
         Dim done As IAsyncResult = host.BeginInvoke(Sub()
@@ -80,13 +82,14 @@ Public Module UI
     ''' <summary>Once a modal dialog opens, keeps its message in LastMessage and hands it to answer.</summary>
     Public Sub WhenDialog(ByVal answer As Action(Of Form))
         Dim timer As New Windows.Forms.Timer With {.Interval = 50}
+        Dim created As Date = Date.Now
         pending.Add(timer)
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                       If f.Modal AndAlso f.Tag Is Nothing Then f.Tag = Date.Now.AddSeconds(0.5)
+                                       If f.Modal AndAlso (Not TypeOf f.Tag Is Date OrElse CDate(f.Tag) < created) Then f.Tag = Date.Now.AddSeconds(0.5)
                                        ' Answered once it has been open a while: Mono's file dialog hangs when it
                                        ' is closed while still making thumbnails of the folder's pictures.
-                                       If f.Modal AndAlso f.Visible AndAlso f.Tag IsNot Nothing AndAlso Date.Now > CDate(f.Tag) Then
+                                       If f.Modal AndAlso f.Visible AndAlso Date.Now > CDate(f.Tag) Then
                                            timer.Stop()
                                            pending.Remove(timer)
                                            Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -211,6 +214,28 @@ Public Module Songs
         f.UseGoldNotes.Checked = False
         SetClipboard(lyrics)
         f.LoadLyricsButton.PerformClick()
+    End Sub
+
+    ''' <summary>Writes the picked song's UltraStar project: BPM 120 (240 in the file), gap 0, and these lines.</summary>
+    Public Function WriteProject(ByVal f As SongEasy.MainForm, ParamArray lines As String()) As String
+        Dim txt As String = Path.Combine(Directory.CreateDirectory(Project(f)).FullName, "My Song.txt")
+        File.WriteAllLines(txt, {"#TITLE:My Song", "#ARTIST:Me", "#MP3:My Song.wav", "#BPM:240", "#GAP:0"}.Concat(lines).Concat({"E"}))
+        Return txt
+    End Function
+
+    ''' <summary>Two tracks: the tempo (120 BPM), then "Vocals" with a choir on channel 0 singing E4 at 1 s, G4 at
+    ''' 2 s and C5 at 3 s, and a piano on channel 1 playing C3 at 1 s.</summary>
+    Public Function VocalMidi() As String
+        Dim vocals As New List(Of Byte) From {0, &HFF, 3, 6}
+        vocals.AddRange(Text.Encoding.ASCII.GetBytes("Vocals"))
+        vocals.AddRange({0, &HC0, 52, 0, &HC1, 0, &H87, &H40, &H90, 64, 100, 0, &H91, 48, 100, &H87, &H40, &H80, 64, 64, 0, &H81, 48, 64,
+                         0, &H90, 67, 100, &H87, &H40, &H80, 67, 64, 0, &H90, 72, 100, &H83, &H60, &H80, 72, 64, 0, &HFF, &H2F, 0})
+        Return MakeMidi(Path.Combine(NewFolder(), "song.mid"), New Byte() {0, &HFF, &H51, 3, 7, &HA1, &H20, 0, &HFF, &H2F, 0}, vocals.ToArray())
+    End Function
+
+    ''' <summary>Makes SONGEASY_MIC_WAV a 440 Hz tone (UltraStar pitch 9), heard once recording starts.</summary>
+    Public Sub SingA()
+        Environment.SetEnvironmentVariable("SONGEASY_MIC_WAV", MakeWav(Path.Combine(NewFolder(), "mic.wav"), 30, 440, 44100))
     End Sub
 
     Public Sub SetClipboard(ByVal text As String)
