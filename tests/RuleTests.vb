@@ -48,6 +48,22 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub StepMania_AnArrowHeldWithShiftIsAMine()
+        UI.Run(Sub()
+                   Dim f = Prepare()
+                   Ready(f, f.StepManiaTab)
+                   Dim shift = Function() (Control.ModifierKeys And Keys.Shift) = Keys.Shift
+                   Process.Start("xdotool", "windowfocus --sync " & f.Handle.ToInt64() & " keydown shift").WaitForExit()
+                   Assert.True(WaitFor(shift, 3))
+                   Hold(f, Keys.D, 1, 2)
+                   Process.Start("xdotool", "keyup shift").WaitForExit()
+                   Assert.True(WaitFor(Function() Not shift(), 3))
+                   Assert.Equal("+ Right M 4 4|", f.SMOut.Text.Replace(vbCrLf, "|"))
+                   Assert.Equal("000M", f.AllArrows(4))
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub LoadSM_PadsAFourRowMeasureAndRefusesTwelveRows()
         UI.Run(Sub()
                    Dim f = Prepare()
