@@ -23,6 +23,7 @@ Namespace Un4seen.Bass
     Public NotInheritable Class Bass
         Private Const FFT_LENGTH As Integer = 8192
         Private Shared ReadOnly clock As New Diagnostics.Stopwatch
+        Private Shared ReadOnly hann As Double() = Window.Hann(FFT_LENGTH)
         Private Shared recording As Single()
         Private Shared recordingFreq As Integer
         Private Shared lastHandle As Integer
@@ -74,7 +75,6 @@ Namespace Un4seen.Bass
         Public Shared Function BASS_ChannelGetData(ByVal handle As Integer, ByVal buffer As Single(), ByVal length As Integer) As Integer
             If handle <> lastHandle OrElse recording Is Nothing OrElse length <> BASSData.BASS_DATA_FFT8192 Then Return -1
             Dim heard As Long = CLng(clock.Elapsed.TotalSeconds * recordingFreq)
-            Dim hann As Double() = Window.Hann(FFT_LENGTH)
             Dim data(FFT_LENGTH - 1) As Complex32
             For i As Integer = 0 To FFT_LENGTH - 1
                 Dim index As Long = heard - FFT_LENGTH + i

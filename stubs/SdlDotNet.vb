@@ -105,6 +105,7 @@ Namespace SdlDotNet.Graphics
     Public Class Font
         Private ReadOnly family As String
         Private ReadOnly size As Integer
+        Private made As Drawing.Font
 
         ''' <summary>
         ''' Reads the family name from the .ttf file. The face itself is taken from the installed
@@ -120,22 +121,20 @@ Namespace SdlDotNet.Graphics
 
         Public Property Bold As Boolean
 
+        ''' <summary>The face, made once and again only when Bold changes.</summary>
         Private Function Face() As Drawing.Font
-            Return New Drawing.Font(family, size, If(Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
+            If made Is Nothing OrElse made.Bold <> Bold Then made = New Drawing.Font(family, size, If(Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
+            Return made
         End Function
 
         Public ReadOnly Property Height As Integer
             Get
-                Using f As Drawing.Font = Face()
-                    Return CInt(Math.Ceiling(f.GetHeight()))
-                End Using
+                Return CInt(Math.Ceiling(Face().GetHeight()))
             End Get
         End Property
 
         Public Function SizeText(ByVal text As String) As Size
-            Using f As Drawing.Font = Face()
-                Return TextRenderer.MeasureText(If(text, ""), f, Drawing.Size.Empty, TextFormatFlags.NoPadding)
-            End Using
+            Return TextRenderer.MeasureText(If(text, ""), Face(), Drawing.Size.Empty, TextFormatFlags.NoPadding)
         End Function
 
         Public Function Render(ByVal text As String, ByVal color As Color, ByVal antiAlias As Boolean) As Surface
@@ -145,10 +144,10 @@ Namespace SdlDotNet.Graphics
         Public Function Render(ByVal text As String, ByVal textColor As Color, ByVal backgroundColor As Color, ByVal antiAlias As Boolean) As Surface
             Dim area As Size = SizeText(text)
             Dim result As New Surface(area.Width, Height)
-            Using g As Drawing.Graphics = result.Canvas(antiAlias), f As Drawing.Font = Face()
+            Using g As Drawing.Graphics = result.Canvas(antiAlias)
                 g.Clear(backgroundColor)
                 g.TextRenderingHint = If(antiAlias, TextRenderingHint.AntiAlias, TextRenderingHint.SingleBitPerPixel)
-                g.DrawString(If(text, ""), f, New SolidBrush(textColor), 0, 0)
+                g.DrawString(If(text, ""), Face(), New SolidBrush(textColor), 0, 0)
             End Using
             Return result
         End Function
