@@ -139,6 +139,7 @@ Partial Public Class MainForm
 
         lyricStart = -1
         Player.URL = SongFile
+        MidiTimeOffset = 0
 
         setSpeed()
         ' Stopping first makes playback start again from the beginning.

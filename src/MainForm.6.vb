@@ -205,8 +205,7 @@ Partial Public Class MainForm
 
                     Dim noteTime As Double = getSecondFromMidiTick(vocalTimes(i))
                     ' The result is the last NoteOn starting at or before tme, found once the
-                    ' first later NoteOn appears. A tme at or after the final NoteOn start gives
-                    ' -1.
+                    ' first later NoteOn appears.
                     If noteTime > tme Then
                         Dim myEventArray2 As String() = vocalEvents(lastNoteIndex).ToString().Split(vbTab.ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                         Dim noteAS As String = myEventArray2(3)
@@ -217,6 +216,9 @@ Partial Public Class MainForm
                 End If
             Next
 
+            ' A tme at or after the final NoteOn start gives that NoteOn; -1 means no NoteOn at all
+            ' (vocalEvents(0) is always a Delay).
+            If lastNoteIndex > 0 Then Return pitchToInteger(vocalEvents(lastNoteIndex).ToString().Split(vbTab.ToCharArray(), StringSplitOptions.RemoveEmptyEntries)(3)) + ULTRASTAR_PITCH_OFFSET
             Return -1
         ElseIf PitchMethod.SelectedIndex = 1 Then
 

@@ -251,6 +251,7 @@ Public Class JobTests
                    Assert.EndsWith("vocal.mid", f.Player.URL)
                    Assert.Equal(4, f.Player.currentMedia.duration, 2)
                    f.BeginPitchRecording.PerformClick()
+                   Assert.True(WaitFor(Function() f.SongDuration > 0))
                    Assert.Equal("Word: one", f.CurrentPitchWord.Text)
                    Hold(f, Keys.N, 1.2, 1.8)
                    Assert.Equal("Last Pitch Added: #16", f.LastNote.Text)
@@ -260,9 +261,14 @@ Public Class JobTests
                    Assert.Equal("Word: two", f.CurrentPitchWord.Text)
                    Assert.EndsWith("trimmed.mid", f.Player.URL)
                    Assert.Equal(1.0, f.MidiTimeOffset, 3)
+                   ' Played from 1 s on: "two" again, then "three" after the last NoteOn (C at 3 s).
+                   Hold(f, Keys.N, 1.6, 1.9)
+                   Hold(f, Keys.N, 2.1, 2.3)
                    Answer("OK")
                    f.SavePitch.PerformClick()
-                   Assert.Equal({": 16 8 16 one", ": 40 8 19 two", ": 60 4 64 three"}, File.ReadAllLines(txt).Skip(5).Take(3))
+                   Assert.Equal({": 16 8 16 one", ": 40 8 19 two", ": 60 4 12 three"}, File.ReadAllLines(txt).Skip(5).Take(3))
+                   f.PlayButton.PerformClick()
+                   Assert.Equal(0.0, f.MidiTimeOffset)
                End Sub)
     End Sub
 
