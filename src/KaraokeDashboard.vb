@@ -56,6 +56,8 @@ Public Class KaraokeDashboard
         MainForm.SETimer.Enabled = False
 
         ' The starting layout must be captured before the first resize call, which scales from it.
+        OriginalWidth = Me.Width
+        OriginalHeight = Me.Height
         locations = New List(Of Point)
         sizes = New List(Of Size)
         For Each c As Control In Me.controls
@@ -150,6 +152,7 @@ Public Class KaraokeDashboard
         If k IsNot Nothing AndAlso IO.File.Exists(k.MusicFile) Then
             Try
                 MainForm.Player.URL = k.MusicFile
+                MainForm.SongDuration = -1
                 MainForm.Player.controls.play()
 
                 ' The preview skips ahead to position 25. Playback errors are ignored so selection

@@ -349,6 +349,7 @@ Public Class JobTests
                    f.StartKaraokeDashboard.PerformClick()
                    Dim dashboard = SongEasy.My.MyProject.Forms.KaraokeDashboard
                    Assert.False(f.Enabled)
+                   Assert.All(dashboard.Controls.Cast(Of Control), Sub(c) Assert.InRange(c.Right, 0, dashboard.ClientSize.Width))
                    Assert.Equal({"Me - My Song"}, dashboard.SongList.Items.Cast(Of Object).Select(Function(s) s.ToString()))
                    dashboard.SongsFilter.Text = "zz"
                    Assert.Equal(0, dashboard.SongList.Items.Count)
@@ -377,6 +378,13 @@ Public Class JobTests
                    Dim scores As String() = File.ReadAllLines(Path.Combine(Project(f), "se-scores.dat"))
                    Assert.StartsWith("Ann`", scores(0))
                    Assert.Equal("Bob`300", scores(1))
+                   ' After a karaoke the main timer runs again: each preview makes it read the song's duration anew.
+                   dashboard.SongList.SelectedIndex = -1
+                   dashboard.SongList.SelectedIndex = 0
+                   Assert.True(WaitFor(Function() f.SongDuration > 0))
+                   dashboard.SongList.SelectedIndex = -1
+                   dashboard.SongList.SelectedIndex = 0
+                   Assert.Equal(-1.0, f.SongDuration)
                    dashboard.Close()
                    Assert.True(f.Enabled)
                    Assert.True(f.SETimer.Enabled)
