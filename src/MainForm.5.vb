@@ -267,7 +267,7 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#COVER:" & IO.Path.GetFileName(CoverPic.Text))
             Try
-                IO.File.Copy(CoverPic.Text, songFolder & "/" & IO.Path.GetFileName(CoverPic.Text), True)
+                CopySongFile(CoverPic.Text, songFolder & "/" & IO.Path.GetFileName(CoverPic.Text))
             Catch ex As Exception
             End Try
         End If
@@ -276,7 +276,7 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundPic.Text))
             Try
-                IO.File.Copy(BackgroundPic.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundPic.Text), True)
+                CopySongFile(BackgroundPic.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundPic.Text))
             Catch ex As Exception
             End Try
         End If
@@ -287,7 +287,7 @@ Partial Public Class MainForm
             ' Val turns a gap that is not a number into 0.
             OutSMFile.WriteLine("#VIDEOGAP:" & Val(VideoGap.Text).ToString)
             Try
-                IO.File.Copy(BackgroundVid.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundVid.Text), True)
+                CopySongFile(BackgroundVid.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundVid.Text))
             Catch ex As Exception
             End Try
         End If
@@ -314,7 +314,7 @@ Partial Public Class MainForm
 
         Try
             ' The asterisk (*) wildcard isn't working using CopyDirectory
-            IO.File.Copy(SongFile, songFolder & "/" & IO.Path.GetFileName(SongFile), True)
+            CopySongFile(SongFile, songFolder & "/" & IO.Path.GetFileName(SongFile))
         Catch ex As Exception
         End Try
 
@@ -587,6 +587,12 @@ Partial Public Class MainForm
 
     End Sub
 
+    ' Copies a file into the song folder. A file that already is the target is left as it is,
+    ' because copying a file onto itself empties it under Mono.
+    Private Sub CopySongFile(ByVal source As String, ByVal target As String)
+        If IO.Path.GetFullPath(source) <> IO.Path.GetFullPath(target) Then IO.File.Copy(source, target, True)
+    End Sub
+
     Private Sub SaveSM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveSM.Click
 
         If Not IO.File.Exists(SongFile) Then
@@ -630,7 +636,7 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#BANNER:" & IO.Path.GetFileName(CoverPic.Text) & ";")
             Try
-                IO.File.Copy(CoverPic.Text, songFolder & "/" & IO.Path.GetFileName(CoverPic.Text), True)
+                CopySongFile(CoverPic.Text, songFolder & "/" & IO.Path.GetFileName(CoverPic.Text))
             Catch ex As Exception
             End Try
         End If
@@ -639,23 +645,26 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundVid.Text) & ";")
             Try
-                IO.File.Copy(BackgroundVid.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundVid.Text), True)
+                CopySongFile(BackgroundVid.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundVid.Text))
             Catch ex As Exception
             End Try
         ElseIf IO.File.Exists(BackgroundPic.Text) Then
             OutSMFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundPic.Text) & ";")
             Try
-                IO.File.Copy(BackgroundPic.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundPic.Text), True)
+                CopySongFile(BackgroundPic.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundPic.Text))
             Catch ex As Exception
             End Try
         End If
 
 
-        ' highestBeat is read from the fifth space-separated field of the last non-empty line of
-        ' SMOut, so the save depends on that line's layout.
+        ' highestBeat is the highest fifth space-separated field (the end beat) over all the lines of
+        ' SMOut, because an arrow placed after a rewind can lie before earlier ones.
         Dim SplitOutPut() As String = SMOut.Text.Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-        Dim SmResults() As String = SplitOutPut(SplitOutPut.Length - 1).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-        Dim highestBeat As Integer = Val(SmResults(4))
+        Dim highestBeat As Integer = 0
+        For Each line As String In SplitOutPut
+            Dim SmResults() As String = line.Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+            highestBeat = Math.Max(highestBeat, Val(SmResults(4)))
+        Next
 
         OutSMFile.WriteLine("#BPMS:0=" & BPM.Text & ";")
         ' The offset is the first beat in seconds, to three decimals.
@@ -685,7 +694,7 @@ Partial Public Class MainForm
 
         Try
             ' The asterisk (*) wildcard isn't working using CopyDirectory
-            IO.File.Copy(SongFile, songFolder & "/" & IO.Path.GetFileName(SongFile), True)
+            CopySongFile(SongFile, songFolder & "/" & IO.Path.GetFileName(SongFile))
         Catch ex As Exception
         End Try
 

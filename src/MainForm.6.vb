@@ -538,7 +538,7 @@ Partial Public Class MainForm
 
         For lineNumber As Integer = 0 To smLines.Length - 1
 
-            ' The line is lowercased, so background and banner paths come out lowercase too.
+            ' Tags are matched on the lowercased line; background and banner names keep their case.
             Dim lowSmStr As String = smLines(lineNumber).ToLower()
             ' Keeps everything after the first "=": "#bpms:0.000=120.000;" gives "120.000".
             If lowSmStr.StartsWith("#bpms") Then BPM.Text = lowSmStr.Substring(lowSmStr.IndexOf("=") + 1).Replace(";", "")
@@ -547,11 +547,11 @@ Partial Public Class MainForm
 
             End If
             If lowSmStr.StartsWith("#background") Then
-                Dim background As String = lowSmStr.Substring(ULTRASTAR_PITCH_OFFSET).Replace(";", "")
+                Dim background As String = smLines(lineNumber).Substring(ULTRASTAR_PITCH_OFFSET).Replace(";", "")
                 If background.Length > 0 Then BackgroundPic.Text = songFolder + "/" + background
             End If
             If lowSmStr.StartsWith("#banner") Then
-                Dim banner As String = lowSmStr.Substring(8).Replace(";", "")
+                Dim banner As String = smLines(lineNumber).Substring(8).Replace(";", "")
                 If banner.Length > 0 Then CoverPic.Text = songFolder + "/" + banner
             End If
 

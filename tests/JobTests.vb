@@ -152,6 +152,12 @@ Public Class JobTests
                    For Each name As String In {"bg.png", "cover.png", "clip.avi", "My Song.wav"}
                        Assert.True(File.Exists(Path.Combine(Project(f), name)), name)
                    Next
+                   ' Saved again from its own copy, the cover keeps its bytes.
+                   f.CoverPic.Text = Path.Combine(Project(f), "cover.png")
+                   f.TabControl1.SelectedTab = f.UltraStarTab
+                   Answer("OK")
+                   f.SaveUSButton.PerformClick()
+                   Assert.Equal(New FileInfo(cover).Length, New FileInfo(f.CoverPic.Text).Length)
                End Sub)
     End Sub
 
@@ -191,7 +197,8 @@ Public Class JobTests
                    Hold(f, Keys.S, 3, 3.1)
                    Tap(f, "c"c, 3.2)
                    Hold(f, Keys.D, 3.5, 3.6)
-                   Assert.Equal("+ Up 1 4 4|+ Left 2 8 12|+ Right 1 14 14|", f.SMOut.Text.Replace(vbCrLf, "|"))
+                   Hold(f, Keys.W, 0.5, 0.6)
+                   Assert.Equal("+ Up 1 4 4|+ Left 2 8 12|+ Right 1 14 14|+ Up 1 2 2|", f.SMOut.Text.Replace(vbCrLf, "|"))
                    Dim cache As String = Directory.CreateDirectory(Path.Combine(f.SongsDirectory, "..", "Cache")).FullName
                    Answer("Yes")
                    f.SaveSM.PerformClick()
@@ -204,8 +211,9 @@ Public Class JobTests
                            charts.Add(sm(i).Trim() & String.Join("", sm.Skip(i + 3).Take(18)))
                        End If
                    Next
-                   Dim medium As String = String.Join("", {"0000", "0000", "0000", "0000", "0010", "0000", "0000", "0000", ",", "2000", "0000", "0000", "0000", "3000", "0000", "0001", "0000", ","})
-                   Assert.Equal("medium:" & medium & " easy:" & medium & " beginner:" & medium.Replace("2000", "0000").Replace("3000", "0000"), String.Join(" ", charts))
+                   Dim medium As String = String.Join("", {"0000", "0000", "0010", "0000", "0010", "0000", "0000", "0000", ",", "2000", "0000", "0000", "0000", "3000", "0000", "0001", "0000", ","})
+                   Dim beginner As String = String.Join("", {"0000", "0000", "0010", "0000", "0000", "0000", "0000", "0000", ",", "2000", "0000", "0000", "0000", "3000", "0000", "0000", "0000", ","})
+                   Assert.Equal("medium:" & medium & " easy:" & medium & " beginner:" & beginner, String.Join(" ", charts))
                End Sub)
     End Sub
 
@@ -214,9 +222,13 @@ Public Class JobTests
         UI.Run(Sub()
                    Dim f = Prepare()
                    Directory.CreateDirectory(Project(f))
-                   File.WriteAllLines(Path.Combine(Project(f), "My Song.sm"), {"#TITLE:My Song;", "#BANNER:cover.png;", "#BACKGROUND:bg.png;", "#BPMS:0=120;", "#OFFSET:-.25;",
+                   File.WriteAllLines(Path.Combine(Project(f), "My Song.sm"), {"#TITLE:My Song;", "#BANNER:Cover.png;", "#BACKGROUND:bg.png;", "#BPMS:0=120;", "#OFFSET:-.25;",
                                       "#NOTES:", "   dance-single:", "   Standard:", "   medium:", "   6:", "   0.300,0.300,0.300,0.300,0.300:",
                                       "1000", "0000", "0200", "0000", "0300", "0000", "0001", "0000", ";"})
+                   Using image As New Bitmap(4, 4)
+                       image.Save(Path.Combine(Project(f), "Cover.png"))
+                   End Using
+                   Dim bytes As Long = New FileInfo(Path.Combine(Project(f), "Cover.png")).Length
                    f.TabControl1.SelectedTab = f.StepManiaTab
                    Answer("OK")
                    f.LoadStepsButton.PerformClick()
@@ -224,9 +236,14 @@ Public Class JobTests
                    Assert.Equal("120", f.BPM.Text)
                    Assert.Equal("-.25", f.firstBeat.Text)
                    Assert.Equal(Project(f) & "/bg.png", f.BackgroundPic.Text)
-                   Assert.Equal(Project(f) & "/cover.png", f.CoverPic.Text)
+                   Assert.Equal(Project(f) & "/Cover.png", f.CoverPic.Text)
                    Assert.Equal("+ Left 1 0 0|+ Down 2 2 4|+ Right 1 6 6|", f.SMOut.Text.Replace(vbCrLf, "|"))
                    Assert.Equal("0300", f.AllArrows(4))
+                   ' Saved back, the banner is still named and keeps its bytes.
+                   Answer("No")
+                   f.SaveSM.PerformClick()
+                   Assert.Contains("#BANNER:Cover.png;", File.ReadAllLines(Path.Combine(Project(f), "My Song.sm")))
+                   Assert.Equal(bytes, New FileInfo(f.CoverPic.Text).Length)
                End Sub)
     End Sub
 
