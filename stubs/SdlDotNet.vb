@@ -133,8 +133,12 @@ Namespace SdlDotNet.Graphics
             End Get
         End Property
 
+        ''' <summary>Trailing spaces count, as in the renderer, so words drawn one after another stand apart.</summary>
+        Private Shared ReadOnly measure As Drawing.Graphics = Drawing.Graphics.FromImage(New Bitmap(1, 1))
+        Private Shared ReadOnly trailing As New StringFormat(StringFormatFlags.MeasureTrailingSpaces)
+
         Public Function SizeText(ByVal text As String) As Size
-            Return TextRenderer.MeasureText(If(text, ""), Face(), Drawing.Size.Empty, TextFormatFlags.NoPadding)
+            Return Drawing.Size.Ceiling(measure.MeasureString(If(text, ""), Face(), PointF.Empty, trailing))
         End Function
 
         Public Function Render(ByVal text As String, ByVal color As Color, ByVal antiAlias As Boolean) As Surface
