@@ -267,7 +267,7 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#COVER:" & IO.Path.GetFileName(CoverPic.Text))
             Try
-                CopySongFile(CoverPic.Text, songFolder & "/" & IO.Path.GetFileName(CoverPic.Text))
+                CopySongFile(CoverPic.Text, songFolder)
             Catch ex As Exception
             End Try
         End If
@@ -276,7 +276,7 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundPic.Text))
             Try
-                CopySongFile(BackgroundPic.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundPic.Text))
+                CopySongFile(BackgroundPic.Text, songFolder)
             Catch ex As Exception
             End Try
         End If
@@ -287,7 +287,7 @@ Partial Public Class MainForm
             ' Val turns a gap that is not a number into 0.
             OutSMFile.WriteLine("#VIDEOGAP:" & Val(VideoGap.Text).ToString)
             Try
-                CopySongFile(BackgroundVid.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundVid.Text))
+                CopySongFile(BackgroundVid.Text, songFolder)
             Catch ex As Exception
             End Try
         End If
@@ -314,7 +314,7 @@ Partial Public Class MainForm
 
         Try
             ' The asterisk (*) wildcard isn't working using CopyDirectory
-            CopySongFile(SongFile, songFolder & "/" & IO.Path.GetFileName(SongFile))
+            CopySongFile(SongFile, songFolder)
         Catch ex As Exception
         End Try
 
@@ -589,7 +589,8 @@ Partial Public Class MainForm
 
     ' Copies a file into the song folder. A file that already is the target is left as it is,
     ' because copying a file onto itself empties it under Mono.
-    Private Sub CopySongFile(ByVal source As String, ByVal target As String)
+    Private Sub CopySongFile(ByVal source As String, ByVal songFolder As String)
+        Dim target As String = songFolder & "/" & IO.Path.GetFileName(source)
         If IO.Path.GetFullPath(source) <> IO.Path.GetFullPath(target) Then IO.File.Copy(source, target, True)
     End Sub
 
@@ -636,7 +637,7 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#BANNER:" & IO.Path.GetFileName(CoverPic.Text) & ";")
             Try
-                CopySongFile(CoverPic.Text, songFolder & "/" & IO.Path.GetFileName(CoverPic.Text))
+                CopySongFile(CoverPic.Text, songFolder)
             Catch ex As Exception
             End Try
         End If
@@ -645,13 +646,13 @@ Partial Public Class MainForm
 
             OutSMFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundVid.Text) & ";")
             Try
-                CopySongFile(BackgroundVid.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundVid.Text))
+                CopySongFile(BackgroundVid.Text, songFolder)
             Catch ex As Exception
             End Try
         ElseIf IO.File.Exists(BackgroundPic.Text) Then
             OutSMFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundPic.Text) & ";")
             Try
-                CopySongFile(BackgroundPic.Text, songFolder & "/" & IO.Path.GetFileName(BackgroundPic.Text))
+                CopySongFile(BackgroundPic.Text, songFolder)
             Catch ex As Exception
             End Try
         End If
@@ -694,7 +695,7 @@ Partial Public Class MainForm
 
         Try
             ' The asterisk (*) wildcard isn't working using CopyDirectory
-            CopySongFile(SongFile, songFolder & "/" & IO.Path.GetFileName(SongFile))
+            CopySongFile(SongFile, songFolder)
         Catch ex As Exception
         End Try
 
