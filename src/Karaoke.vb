@@ -148,7 +148,7 @@ Module Karaoke
 
         'read the notes in
         For Each line As String In Lines
-            If line <> "" Then
+            If line.Trim <> "" Then
                 ' Tokens are lowercased, so "F" is accepted as a freestyle marker too.
                 Dim allWords() As String = line.ToLower.Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                 If allWords(0).StartsWith("-") Then
@@ -818,6 +818,8 @@ Module Karaoke
             Try
                 IO.File.Copy(MainForm.BackgroundPic.Text, fText, True)
             Catch ex As Exception
+                ' Without a fresh copy the picture is read from where it is, not from an old copy.
+                fText = MainForm.BackgroundPic.Text
             End Try
 
 

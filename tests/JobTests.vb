@@ -337,10 +337,24 @@ Public Class JobTests
         UI.Run(Sub()
                    SingA()
                    Dim f = Prepare(3)
-                   WriteProject(f, ": 8 8 9 la")
+                   WriteProject(f, "#BACKGROUND:bg.png", "  ", ": 8 8 9 la")
+                   Dim paint = Sub(file As String, color As Color)
+                                   Using image As New Bitmap(4, 4), g As Graphics = Graphics.FromImage(image)
+                                       g.Clear(color)
+                                       image.Save(file)
+                                   End Using
+                               End Sub
+                   paint(Path.Combine(Project(f), "bg.png"), Color.Blue)
+                   ' The copy of an earlier song's background is held open, so this song's cannot be copied over it.
+                   Dim earlier As String = Path.Combine(Application.StartupPath, "tempbg.png")
+                   paint(earlier, Color.Red)
                    f.TabControl1.SelectedTab = f.KaraokeTab
                    Answer("OK")
-                   f.KaraokeButton.PerformClick()
+                   Using held As New FileStream(earlier, FileMode.Open, FileAccess.Read, FileShare.None)
+                       f.KaraokeButton.PerformClick()
+                   End Using
+                   Dim background As Bitmap = GetType(SdlDotNet.Graphics.Surface).GetField("Bitmap", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(SongEasy.Karaoke.BackgroundImage)
+                   Assert.Equal(Color.Blue.ToArgb(), background.GetPixel(background.Width \ 2, background.Height \ 2).ToArgb())
                    Assert.True(WaitFor(Function() Application.OpenForms.Cast(Of Form).Any(Function(w) w.Text = "SongEasy Karaoke")))
                    Assert.False(f.SETimer.Enabled)
                    Assert.True(WaitFor(Function() LastMessage.StartsWith("Score: "), 15), LastMessage)
