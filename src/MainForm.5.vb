@@ -102,10 +102,11 @@ Partial Public Class MainForm
         If IO.File.Exists(MP3Dir) Then FindFile.InitialDirectory = IO.Path.GetDirectoryName(MP3Dir)
         If FindFile.ShowDialog() = Windows.Forms.DialogResult.OK Then
             SongFile = FindFile.FileName
+        Else
+            ' A cancelled dialog keeps the song, the lyrics and the arrows as they are.
+            Return
         End If
 
-        ' This checks SongFile rather than the dialog result, so a cancelled dialog with an
-        ' existing earlier song still clears the lyrics and arrows.
         If IO.File.Exists(SongFile) Then
             MP3Dir = SongFile
             saveOptions()

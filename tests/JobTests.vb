@@ -54,6 +54,10 @@ Public Class JobTests
                    Dim f = Prepare()
                    f.OutputBox.Text = ": 0 1 64 old"
                    f.SMOut.Text = "+ Up 1 0 0"
+                   ' A cancelled dialog keeps them.
+                   Answer("Cancel")
+                   f.PickSongButton.PerformClick()
+                   Assert.Equal("+ Up 1 0 0", f.SMOut.Text)
                    Dim song As String = MakeWav(Path.Combine(NewFolder(), "Other.ogg.wav"), 2)
                    Answer("Open", song)
                    f.PickSongButton.PerformClick()
