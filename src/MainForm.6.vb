@@ -205,8 +205,9 @@ Partial Public Class MainForm
 
                     Dim noteTime As Double = getSecondFromMidiTick(vocalTimes(i))
                     ' The result is the last NoteOn starting at or before tme, found once the
-                    ' first later NoteOn appears.
+                    ' first later NoteOn appears; a tme before the first NoteOn gives -1.
                     If noteTime > tme Then
+                        If lastNoteIndex = 0 Then Return -1
                         Dim myEventArray2 As String() = vocalEvents(lastNoteIndex).ToString().Split(vbTab.ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                         Dim noteAS As String = myEventArray2(3)
                         Return pitchToInteger(noteAS) + ULTRASTAR_PITCH_OFFSET

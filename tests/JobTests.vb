@@ -274,6 +274,9 @@ Public Class JobTests
                    f.BeginPitchRecording.PerformClick()
                    Assert.True(WaitFor(Function() f.SongDuration > 0))
                    Assert.Equal("Word: one", f.CurrentPitchWord.Text)
+                   ' Before the first vocal note (E at 1 s) there is no pitch.
+                   At(f, 0.5)
+                   Assert.True(WaitFor(Function() f.CurrentPlayingPitch.Text = "Current Pitch: #-1"), f.CurrentPlayingPitch.Text)
                    Hold(f, Keys.N, 1.2, 1.8)
                    Assert.Equal("Last Pitch Added: #16", f.LastNote.Text)
                    Hold(f, Keys.N, 2.6, 2.9)
