@@ -218,6 +218,11 @@ Public Class JobTests
                    Dim medium As String = String.Join("", {"0000", "0000", "0010", "0000", "0010", "0000", "0000", "0000", ",", "2000", "0000", "0000", "0000", "3000", "0000", "0001", "0000", ","})
                    Dim beginner As String = String.Join("", {"0000", "0000", "0010", "0000", "0000", "0000", "0000", "0000", ",", "2000", "0000", "0000", "0000", "3000", "0000", "0000", "0000", ","})
                    Assert.Equal("medium:" & medium & " easy:" & medium & " beginner:" & beginner, String.Join(" ", charts))
+                   ' With no steps the charts are saved too.
+                   f.ClearSM.PerformClick()
+                   Answer("No")
+                   f.SaveSM.PerformClick()
+                   Assert.StartsWith("StepMania song saved", LastMessage)
                End Sub)
     End Sub
 
