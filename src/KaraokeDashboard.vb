@@ -209,6 +209,7 @@ Public Class KaraokeDashboard
             newHS.score = score
             song.highscores.Add(newHS)
             song.saveScores()
+            Return True
         End If
     End Function
 End Class

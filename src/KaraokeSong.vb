@@ -45,8 +45,10 @@ Public Class KaraokeSong
     End Function
 
     Public Function saveScores() As Boolean
-        ' Sorts highest first (see HighScore.CompareTo), then rewrites the whole file.
+        ' Sorts highest first (see HighScore.CompareTo), keeps the best five, then rewrites the
+        ' whole file.
         HighScores.Sort()
+        If HighScores.Count > 5 Then HighScores.RemoveRange(5, HighScores.Count - 5)
         updateScores(KaraokeDashboard.HighScoresList)
        
         Dim f As New IO.StreamWriter(HighScoreFile, False)

@@ -159,7 +159,7 @@ Public Class RuleTests
                    Assert.Equal(5, File.ReadAllLines(song.HighScoreFile).Length)
                    Answer("OK", "Ann")
                    dashboard.ProcessScore(song, 450)
-                   Assert.Equal({"A`500", "Ann`450", "B`400", "C`300", "D`200", "E`100"}, File.ReadAllLines(song.HighScoreFile))
+                   Assert.Equal({"A`500", "Ann`450", "B`400", "C`300", "D`200"}, File.ReadAllLines(song.HighScoreFile))
                    Assert.Equal("Ann: 450", dashboard.HighScoresList.Items(1))
                End Sub)
     End Sub
