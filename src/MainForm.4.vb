@@ -25,14 +25,14 @@ Partial Public Class MainForm
     Private Sub loadOptions()
         If Not File.Exists(SEOptions) Then Exit Sub
         Try
-            Dim reader As New StreamReader(SEOptions)
-            SongsDirectory = reader.ReadLine
-            MIDIDir = reader.ReadLine
-            MP3Dir = reader.ReadLine
-            RecThresh.Text = reader.ReadLine
-            UseGoldNotes.Checked = reader.ReadLine
-            KeepDashes.Checked = reader.ReadLine
-            reader.Close()
+            Using reader As New StreamReader(SEOptions)
+                SongsDirectory = reader.ReadLine
+                MIDIDir = reader.ReadLine
+                MP3Dir = reader.ReadLine
+                RecThresh.Text = reader.ReadLine
+                UseGoldNotes.Checked = reader.ReadLine
+                KeepDashes.Checked = reader.ReadLine
+            End Using
             ' This runs only if all six lines were read, and on success it saves the options
             ' again.
             SetSongDir()
@@ -327,8 +327,9 @@ Partial Public Class MainForm
                 AllArrows(startArrowBeat) = AllArrows(startArrowBeat).Insert(arrowDir, "0")
                 AllArrows(endArrowBeat) = AllArrows(endArrowBeat).Remove(arrowDir, 1)
                 AllArrows(endArrowBeat) = AllArrows(endArrowBeat).Insert(arrowDir, "0")
-                ' Half-beat units match PlaceArrow, so playback rewinds to the undone arrow.
-                SetNewPosition(BeatNumbertoTime(startArrowBeat, 2) - CORRECTION_TIME)
+                ' Half-beat units and the first-beat offset match PlaceArrow, so playback rewinds to
+                ' the undone arrow.
+                SetNewPosition(BeatNumbertoTime(startArrowBeat, 2) - Val(firstBeat.Text) - CORRECTION_TIME)
 
 
             Case "r"            'reset current pitch line
@@ -403,7 +404,7 @@ Partial Public Class MainForm
                 Dim totalBeatPos As Integer = Val(lastRow(1))
                 Dim totalBeatLength As Integer = totalBeatPos + Val(lastRow(2))
 
-                Dim timeStartLyric As Double = BeatNumbertoTime(totalBeatPos, 8)
+                Dim timeStartLyric As Double = BeatNumbertoTime(totalBeatPos, 8) + Val(firstBeat.Text)
                 lastLyricEnd = BeatNumbertoTime(totalBeatLength, 8) + Val(firstBeat.Text)
                 SetNewPosition(timeStartLyric - CORRECTION_TIME)
                 currentWordPosition = currentWordPosition - 1
