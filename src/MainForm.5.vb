@@ -317,6 +317,8 @@ Partial Public Class MainForm
             ' The asterisk (*) wildcard isn't working using CopyDirectory
             CopySongFile(SongFile, songFolder)
         Catch ex As Exception
+            MsgBox("Could not copy the song file to '" & songFolder & "', make sure you have the correct permissions.")
+            Return
         End Try
 
         MsgBox("UltraStar song saved. Use the next tab to set pitch (unless you want to use an editor like YASS).", vbOKOnly, "Saved.")
@@ -698,6 +700,8 @@ Partial Public Class MainForm
             ' The asterisk (*) wildcard isn't working using CopyDirectory
             CopySongFile(SongFile, songFolder)
         Catch ex As Exception
+            MsgBox("Could not copy the song file to '" & songFolder & "', make sure you have the correct permissions.")
+            Return
         End Try
 
 
