@@ -768,9 +768,14 @@ Module Karaoke
         Particles.RadiusMax = 6
         Particles.LifeMax = 40
         Particles.LifeMin = 35
+        ' A new system each time, so the emitter is registered once however many songs are sung.
+        ParticlesSystem = New SdlDotNet.Particles.ParticleSystem()
         ParticlesSystem.Add(Particles)
 
         'Update the font
+        If Not visFnt Is Nothing Then visFnt.Close()
+        If Not fnt Is Nothing Then fnt.Close()
+        If Not smfnt Is Nothing Then smfnt.Close()
         visFnt = New Font(Application.StartupPath & "/arial.ttf", Screen.Height * 0.06)
         visFnt.Bold = True
 

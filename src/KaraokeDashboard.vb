@@ -25,6 +25,7 @@ Public Class KaraokeDashboard
         ' Rounded to whole points. A form 1.5 times its original height gives 12.
         newFontSize = (8 * HeightScale)
         Dim fontSizeScaled As New Drawing.Font(Label1.Font.FontFamily, newFontSize, FontStyle.Bold)
+        Dim oldFont As Drawing.Font = Label1.Font
         Dim i As Integer = 0
         Dim c As Control
         ' The index i relies on Me.Controls keeping the same order used to fill Locations and
@@ -35,6 +36,8 @@ Public Class KaraokeDashboard
             c.Font = fontSizeScaled
             i += 1
         Next
+        ' The font of the previous resize is released; the form's own font stays.
+        If oldFont IsNot Me.Font Then oldFont.Dispose()
     End Sub
 
     Private Sub UpdateLocation(ByRef location As Point, ByVal i As Integer)
@@ -138,6 +141,8 @@ Public Class KaraokeDashboard
 
     Private Sub SongList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SongList.SelectedIndexChanged
         Dim k As KaraokeSong = SongList.SelectedItem        
+        ' The previous cover is released, so its file is no longer held open.
+        If CoverPicture.Image IsNot Nothing Then CoverPicture.Image.Dispose()
         If k IsNot Nothing AndAlso IO.File.Exists(k.CoverFile) Then
             Try
                 ' An unreadable image clears the picture rather than interrupting browsing.

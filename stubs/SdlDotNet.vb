@@ -141,6 +141,10 @@ Namespace SdlDotNet.Graphics
             Return Drawing.Size.Ceiling(measure.MeasureString(If(text, ""), Face(), PointF.Empty, trailing))
         End Function
 
+        Public Sub Close()
+            If made IsNot Nothing Then made.Dispose()
+        End Sub
+
         Public Function Render(ByVal text As String, ByVal color As Color, ByVal antiAlias As Boolean) As Surface
             Return Render(text, color, Color.Transparent, antiAlias)
         End Function
