@@ -116,8 +116,8 @@ Module Karaoke
         ' 12) + 9 = 19 and lane 10.
         n.Note = ((Note + 3 + 288) Mod 12) + 9
 
-        n.StartTime = MainForm.BeatNumbertoTime(startBeat, 8)
-        n.Length = MainForm.BeatNumbertoTime(beatLength, 8)
+        n.StartTime = MainForm.BeatNumbertoTime(startBeat, MainForm.BEAT_MULTIPLIER_FOR_ULTRASTAR)
+        n.Length = MainForm.BeatNumbertoTime(beatLength, MainForm.BEAT_MULTIPLIER_FOR_ULTRASTAR)
         n.EndTime = n.StartTime + n.Length
 
         n.HitStop = False
@@ -194,13 +194,13 @@ Module Karaoke
     Private Function pixelsToTime(ByVal pixelCount As Double, ByVal sheetWidth As Double) As Double
         Dim returnTime As Double
         ' 250 pixels make one second, so 500 px is 2 s.
-        returnTime = pixelCount / 250
+        returnTime = pixelCount / PIXEL_PER_SECOND
         Return returnTime
     End Function
 
     Private Function timeToPixels(ByVal time As Double, ByVal sheetWidth As Double) As Double
         Dim returnPixelCount As Double
-        returnPixelCount = time * 250
+        returnPixelCount = time * PIXEL_PER_SECOND
         Return returnPixelCount
     End Function
 
@@ -399,7 +399,7 @@ Module Karaoke
         ' quarter of the height tall, split into 12 lanes.
         Dim timegreen As Double = total_width * 0.05
         Dim timewidth As Double = total_width * 0.9
-        Dim timeheight As Double = total_height * NOTE_WIGGLE_ROOM
+        Dim timeheight As Double = total_height * 0.25
 
         Dim noteheight As Double = timeheight / 12
         Dim lineWidth As Double = noteheight / 2

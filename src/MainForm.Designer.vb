@@ -228,7 +228,7 @@ Partial Class MainForm
         Me.VideoGap.Location = New System.Drawing.Point(68, 141)
         Me.VideoGap.Name = "VideoGap"
         Me.VideoGap.Size = New System.Drawing.Size(118, 20)
-        Me.VideoGap.TabIndex = ULTRASTAR_PITCH_OFFSET
+        Me.VideoGap.TabIndex = 12
         '
         'Label17
         '
@@ -286,7 +286,7 @@ Partial Class MainForm
         Me.Label7.Location = New System.Drawing.Point(2, 88)
         Me.Label7.Name = "Label7"
         Me.Label7.Size = New System.Drawing.Size(70, 13)
-        Me.Label7.TabIndex = MIDI_SPEED_MULTIPLIER
+        Me.Label7.TabIndex = 10
         Me.Label7.Text = "Cover Image:"
         '
         'BrowseBV
@@ -303,7 +303,7 @@ Partial Class MainForm
         Me.BackgroundVid.Location = New System.Drawing.Point(100, 113)
         Me.BackgroundVid.Name = "BackgroundVid"
         Me.BackgroundVid.Size = New System.Drawing.Size(86, 20)
-        Me.BackgroundVid.TabIndex = MIDI_SPEED_MULTIPLIER
+        Me.BackgroundVid.TabIndex = 10
         '
         'Label6
         '
@@ -575,7 +575,7 @@ Partial Class MainForm
         'Label18
         '
         Me.Label18.AutoSize = True
-        Me.Label18.Location = New System.Drawing.Point(3, MIDI_SPEED_MULTIPLIER)
+        Me.Label18.Location = New System.Drawing.Point(3, 10)
         Me.Label18.Name = "Label18"
         Me.Label18.Size = New System.Drawing.Size(73, 13)
         Me.Label18.TabIndex = 27
@@ -626,7 +626,7 @@ Partial Class MainForm
         Me.Label16.Location = New System.Drawing.Point(77, 133)
         Me.Label16.Name = "Label16"
         Me.Label16.Size = New System.Drawing.Size(162, 13)
-        Me.Label16.TabIndex = ULTRASTAR_PITCH_OFFSET
+        Me.Label16.TabIndex = 12
         Me.Label16.Text = "Tap R to make corrections."
         '
         'Label15
@@ -783,7 +783,7 @@ Partial Class MainForm
         Me.DLab.Location = New System.Drawing.Point(107, 54)
         Me.DLab.Name = "DLab"
         Me.DLab.Size = New System.Drawing.Size(16, 13)
-        Me.DLab.TabIndex = MIDI_SPEED_MULTIPLIER
+        Me.DLab.TabIndex = 10
         Me.DLab.Text = "D"
         '
         'ALab
@@ -908,7 +908,7 @@ Partial Class MainForm
         Me.PlayButton.Location = New System.Drawing.Point(7, 297)
         Me.PlayButton.Name = "PlayButton"
         Me.PlayButton.Size = New System.Drawing.Size(64, 27)
-        Me.PlayButton.TabIndex = ULTRASTAR_PITCH_OFFSET
+        Me.PlayButton.TabIndex = 12
         Me.PlayButton.Text = "Play Song"
         Me.PlayButton.UseVisualStyleBackColor = True
         '
@@ -941,7 +941,7 @@ Partial Class MainForm
         Me.SongsDirLabel.Name = "SongsDirLabel"
         Me.SongsDirLabel.ReadOnly = True
         Me.SongsDirLabel.Size = New System.Drawing.Size(144, 20)
-        Me.SongsDirLabel.TabIndex = ULTRASTAR_PITCH_OFFSET
+        Me.SongsDirLabel.TabIndex = 12
         Me.SongsDirLabel.TabStop = False
         Me.SongsDirLabel.Text = "Songs Directory Not Set"
         '

@@ -168,14 +168,14 @@ Partial Public Class MainForm
     Private Sub addLyric(ByVal Lyric As String, ByVal startLyric As Double, ByVal LyricBeatLength As Double)
         ' Lyric positions and lengths are in eighths of a beat, taken relative to the first-beat
         ' offset.
-        startLyric = timeToBeatNumber(startLyric - Val(firstBeat.Text), 8)
-        LyricBeatLength = timeToBeatNumber(LyricBeatLength, 8)
+        startLyric = timeToBeatNumber(startLyric - Val(firstBeat.Text), BEAT_MULTIPLIER_FOR_ULTRASTAR)
+        LyricBeatLength = timeToBeatNumber(LyricBeatLength, BEAT_MULTIPLIER_FOR_ULTRASTAR)
 
         Dim lastChar As String
         Dim sign As String = ":"
         ' Only notes longer than 3 eighth-beats can be gold, and then with a 1 in 15 chance,
-        ' because Next(0, 15) returns 0 to 14.
-        If (UseGoldNotes.Checked And Round(LyricBeatLength) > 3 And randNum.Next(0, 15) = 0) Then sign = "*"
+        ' because Next(0, SPECIAL_NOTE_PER_NOTES_FOR_ULTRASTAR) returns 0 to 14.
+        If (UseGoldNotes.Checked And Round(LyricBeatLength) > 3 And randNum.Next(0, SPECIAL_NOTE_PER_NOTES_FOR_ULTRASTAR) = 0) Then sign = "*"
         Dim lyr As String = Lyric.Replace("@", "-")
         If Not (KeepDashes.Checked) Then lyr = lyr.Replace("-", "")
         ' Each lyric line is "sign start length 64 text". The "x" key reads fields 1, 2 and 4 back
@@ -195,7 +195,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub addPageBreak(ByVal startBreak As Double)
-        startBreak = timeToBeatNumber(startBreak - Val(firstBeat.Text), 8)
+        startBreak = timeToBeatNumber(startBreak - Val(firstBeat.Text), BEAT_MULTIPLIER_FOR_ULTRASTAR)
         OutputBox.Text = OutputBox.Text & "- " & Round(startBreak).ToString & vbCrLf
     End Sub
 
@@ -284,9 +284,9 @@ Partial Public Class MainForm
                     Dim currentBeat As Integer = Math.Floor(tme / totalBeatLength)
                     Dim firstBeatTime As Double = tme - currentBeat * totalBeatLength
 
-                    If beatHits < 15 Then
-                        BPM.Text = (15 - beatHits).ToString & " Taps.."
-                        firstBeat.Text = (15 - beatHits).ToString & " Taps.."
+                    If beatHits < BEATS_TO_TAP Then
+                        BPM.Text = (BEATS_TO_TAP - beatHits).ToString & " Taps.."
+                        firstBeat.Text = (BEATS_TO_TAP - beatHits).ToString & " Taps.."
                     Else
                         BPM.Text = (60 / totalBeatLength).ToString("#.###")
                         firstBeat.Text = (-firstBeatTime).ToString("#.####")
@@ -329,7 +329,7 @@ Partial Public Class MainForm
                 AllArrows(endArrowBeat) = AllArrows(endArrowBeat).Insert(arrowDir, "0")
                 ' Half-beat units and the first-beat offset match PlaceArrow, so playback rewinds to
                 ' the undone arrow.
-                SetNewPosition(BeatNumbertoTime(startArrowBeat, 2) - Val(firstBeat.Text) - CORRECTION_TIME)
+                SetNewPosition(BeatNumbertoTime(startArrowBeat, BEAT_MULTIPLIER_FOR_SM) - Val(firstBeat.Text) - CORRECTION_TIME)
 
 
             Case "r"            'reset current pitch line
@@ -404,8 +404,8 @@ Partial Public Class MainForm
                 Dim totalBeatPos As Integer = Val(lastRow(1))
                 Dim totalBeatLength As Integer = totalBeatPos + Val(lastRow(2))
 
-                Dim timeStartLyric As Double = BeatNumbertoTime(totalBeatPos, 8) + Val(firstBeat.Text)
-                lastLyricEnd = BeatNumbertoTime(totalBeatLength, 8) + Val(firstBeat.Text)
+                Dim timeStartLyric As Double = BeatNumbertoTime(totalBeatPos, BEAT_MULTIPLIER_FOR_ULTRASTAR) + Val(firstBeat.Text)
+                lastLyricEnd = BeatNumbertoTime(totalBeatLength, BEAT_MULTIPLIER_FOR_ULTRASTAR) + Val(firstBeat.Text)
                 SetNewPosition(timeStartLyric - CORRECTION_TIME)
                 currentWordPosition = currentWordPosition - 1
                 updateCurrentWord()
@@ -435,8 +435,8 @@ Partial Public Class MainForm
 
     Private Sub PlaceArrow(ByVal keyDir As KeyDirection, ByVal startArrow As Double, ByVal endArrow As Double)
         If (AllArrows Is Nothing) OrElse AllArrows(0) Is Nothing Then Exit Sub
-        Dim startBeat As Integer = timeToBeatNumber(startArrow + Val(firstBeat.Text), 2)
-        Dim endBeat As Integer = timeToBeatNumber(endArrow + Val(firstBeat.Text), 2)
+        Dim startBeat As Integer = timeToBeatNumber(startArrow + Val(firstBeat.Text), BEAT_MULTIPLIER_FOR_SM)
+        Dim endBeat As Integer = timeToBeatNumber(endArrow + Val(firstBeat.Text), BEAT_MULTIPLIER_FOR_SM)
         If startBeat < 0 Or endBeat < 0 Then Exit Sub
         Dim arrowCode As String
         If My.Computer.Keyboard.ShiftKeyDown Then

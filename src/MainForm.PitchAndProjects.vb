@@ -139,8 +139,8 @@ Partial Public Class MainForm
 
         Dim note As Integer = CInt(p2)
 
-        ' Results 9 to 12 are shifted down by ULTRASTAR_PITCH_OFFSET; 0 to 8 pass through.
-        If note > 8 Then note -= ULTRASTAR_PITCH_OFFSET
+        ' Results 9 to 12 are shifted down an octave; 0 to 8 pass through.
+        If note > 8 Then note -= 12
 
         Return note
     End Function
@@ -317,13 +317,13 @@ Partial Public Class MainForm
                 firstBeat.Text = (Val(s.Substring(5).Replace(",", ".")) / 1000.0).ToString("0.####")
             End If
             If s.ToLower().StartsWith("#background:") Then
-                BackgroundPic.Text = Path.GetDirectoryName(pitchTXTfile) + "/" + s.Substring(ULTRASTAR_PITCH_OFFSET)
+                BackgroundPic.Text = Path.GetDirectoryName(pitchTXTfile) + "/" + s.Substring(12)
             End If
             If s.ToLower().StartsWith("#video:") Then
                 BackgroundVid.Text = Path.GetDirectoryName(pitchTXTfile) + "/" + s.Substring(7)
             End If
             If s.ToLower().StartsWith("#videogap:") Then
-                VideoGap.Text = Val(s.Substring(MIDI_SPEED_MULTIPLIER))
+                VideoGap.Text = Val(s.Substring(10))
             End If
             ' Matched ignoring case, but any space inside the tag misses it.
             If s.ToLower().StartsWith("#relative:yes") Then
@@ -462,9 +462,9 @@ Partial Public Class MainForm
         sa = s.Split(" ".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
 
         ' The fields are type, start beat, length, pitch, then the word text.
-        wordSavedStartTime = BeatNumbertoTime(Val(sa(1)), 8)
+        wordSavedStartTime = BeatNumbertoTime(Val(sa(1)), BEAT_MULTIPLIER_FOR_ULTRASTAR)
         ' The end gets 0.25 s of padding but is clipped to the next word's start.
-        wordSavedEndTime = wordSavedStartTime + BeatNumbertoTime(Val(sa(2)), 8) + 0.25 '+0.25 from SINGING_SPACE
+        wordSavedEndTime = wordSavedStartTime + BeatNumbertoTime(Val(sa(2)), BEAT_MULTIPLIER_FOR_ULTRASTAR) + 0.25 '+0.25 from SINGING_SPACE
         Dim endstart As Double = TimeOfNextWordStart()
         If (wordSavedEndTime > endstart) Then wordSavedEndTime = endstart
 
@@ -485,7 +485,7 @@ Partial Public Class MainForm
         ' applies.
         If s = "" Then Return 99999999999.0
         Dim sa As String() = s.Split(" ".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
-        Return BeatNumbertoTime(Val(sa(1)), 8)
+        Return BeatNumbertoTime(Val(sa(1)), BEAT_MULTIPLIER_FOR_ULTRASTAR)
     End Function
 
     Private Sub SavePitch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SavePitch.Click
@@ -548,7 +548,7 @@ Partial Public Class MainForm
 
             End If
             If lowSmStr.StartsWith("#background") Then
-                Dim background As String = smLines(lineNumber).Substring(ULTRASTAR_PITCH_OFFSET).Replace(";", "")
+                Dim background As String = smLines(lineNumber).Substring(12).Replace(";", "")
                 If background.Length > 0 Then BackgroundPic.Text = songFolder + "/" + background
             End If
             If lowSmStr.StartsWith("#banner") Then

@@ -33,7 +33,7 @@ Partial Public Class MainForm
                     ' A break is added when the speed-scaled gap since the last lyric passes the
                     ' threshold or when this word would fill the page, but never before the first
                     ' lyric; e.g. a 2 s gap at speed 50 counts as 1 s.
-                    Dim PageBreakMS As Double = BeatNumbertoTime(1, 8)
+                    Dim PageBreakMS As Double = BeatNumbertoTime(1, BEAT_MULTIPLIER_FOR_ULTRASTAR)
 
                     ' Don't let the page break collide with the next lyric
                     If PageBreakMS + lastLyricEnd > lyricStart Then PageBreakMS = 0
@@ -127,10 +127,10 @@ Partial Public Class MainForm
 
 
         Dim currentSpeed As Integer = Val(SongSpeed.Text)
-        ' The rate is limited to MIDI_SPEED_MULTIPLIER through 200 percent; e.g. 150 gives a
+        ' The rate is limited to 10 through 200 percent; e.g. 150 gives a
         ' player rate of 1.5.
         If currentSpeed > 200 Then currentSpeed = 200
-        If currentSpeed < MIDI_SPEED_MULTIPLIER Then currentSpeed = MIDI_SPEED_MULTIPLIER
+        If currentSpeed < 10 Then currentSpeed = 10
 
         Player.settings.rate = currentSpeed / 100
 
@@ -360,7 +360,7 @@ Partial Public Class MainForm
         ' This guards against a position that is zero, NaN or infinite before it is turned into a
         ' beat.
         If SongPos > 0 And Not Double.IsNaN(SongPos) And Not Double.IsInfinity(SongPos) Then
-            Dim cBeat As Integer = timeToBeatNumber(SongPos, 2)
+            Dim cBeat As Integer = timeToBeatNumber(SongPos, BEAT_MULTIPLIER_FOR_SM)
             SMCMarker.Text = "Current Marker: " & cBeat.ToString
         Else
             SMCMarker.Text = "Current Marker: --"
@@ -680,7 +680,7 @@ Partial Public Class MainForm
         OutSMFile.WriteLine("#SAMPLELENGTH:20.0;")
 
         ' The rows are copied so that thinning the easier charts never alters AllArrows itself.
-        Dim AllModifiedArrows(4000) As String
+        Dim AllModifiedArrows(MAX_ARROWS) As String
 
 
         For i As Integer = 0 To MAX_ARROWS
