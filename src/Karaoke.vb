@@ -192,16 +192,12 @@ Module Karaoke
     End Sub
 
     Private Function pixelsToTime(ByVal pixelCount As Double, ByVal sheetWidth As Double) As Double
-        Dim returnTime As Double
         ' 250 pixels make one second, so 500 px is 2 s.
-        returnTime = pixelCount / PIXEL_PER_SECOND
-        Return returnTime
+        Return pixelCount / PIXEL_PER_SECOND
     End Function
 
     Private Function timeToPixels(ByVal time As Double, ByVal sheetWidth As Double) As Double
-        Dim returnPixelCount As Double
-        returnPixelCount = time * PIXEL_PER_SECOND
-        Return returnPixelCount
+        Return time * PIXEL_PER_SECOND
     End Function
 
     Private Sub drawLine(ByRef s As Surface, ByVal clr As Color, ByVal x1 As Single, ByVal y1 As Single, ByVal x2 As Single, ByVal y2 As Single)

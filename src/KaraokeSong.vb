@@ -17,8 +17,7 @@ Public Class KaraokeSong
     ''' This text is what the song list shows, sorts by and filters on.
     ''' </summary>
     Public Overrides Function toString() As String
-        Dim retStr = Artist & " - " & SongName
-        Return retStr
+        Return Artist & " - " & SongName
     End Function
 
     ''' <summary>

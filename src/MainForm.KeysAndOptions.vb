@@ -160,9 +160,7 @@ Partial Public Class MainForm
 
     Public Function BeatNumbertoTime(ByVal beat As Double, ByVal multiplier As Double) As Double
         ' returns the time for a given beat number with the specified BPM multiplier
-        Dim beatTime As Double = beat / (Val(BPM.Text) * multiplier) * 60
-
-        Return beatTime
+        Return beat / (Val(BPM.Text) * multiplier) * 60
     End Function
 
     Private Sub addLyric(ByVal Lyric As String, ByVal startLyric As Double, ByVal LyricBeatLength As Double)

@@ -85,13 +85,13 @@ Partial Public Class MainForm
                 If MyEventArray(3) = InstrumentList.Text.Trim() Then
                     ' Field 2 is a hex channel such as "0x03"; Substring(2) drops the "0x". This
                     ' method sets vocalChannel only on a matching ProgramChange.
-                    vocalChannel = CInt(Integer.Parse(MyEventArray(2).Substring(2), System.Globalization.NumberStyles.HexNumber))
+                    vocalChannel = Integer.Parse(MyEventArray(2).Substring(2), System.Globalization.NumberStyles.HexNumber)
                 End If
             End If
 
             CurrentChannel = -1
             If MyEventArray(2).StartsWith("0x") Then
-                CurrentChannel = CInt(Integer.Parse(MyEventArray(2).Substring(2), System.Globalization.NumberStyles.HexNumber))
+                CurrentChannel = Integer.Parse(MyEventArray(2).Substring(2), System.Globalization.NumberStyles.HexNumber)
                 ' MIDI channels run 0 to 15; anything higher counts as no channel.
                 If CurrentChannel > 15 Then CurrentChannel = -1
             End If
@@ -135,9 +135,7 @@ Partial Public Class MainForm
         ' p is octaves above C0_FREQ, and its fraction times 12 is the rounded semitone. Example:
         ' C0_FREQ * 2^3.25 gives fraction 0.25, so note 3. A fraction above 11.5/12 rounds to 12.
         ' VB Mod keeps the sign, so a freq below C0_FREQ gives a negative note.
-        Dim p2 As Double = Math.Round((p Mod 1) * 12)
-
-        Dim note As Integer = CInt(p2)
+        Dim note As Integer = Math.Round((p Mod 1) * 12)
 
         ' Results 9 to 12 are shifted down an octave; 0 to 8 pass through.
         If note > 8 Then note -= 12
@@ -177,15 +175,13 @@ Partial Public Class MainForm
 
     Private Function getSecondFromMidiTick(ByVal tick As Long) As Double
         ' Example: Division 480, MidiTempo 500000, tick 960 gives 960 / 480 / 2 = 1.0 s.
-        Dim sec As Double = tick / CDbl(MidiSong.Division) / (1000000 / MidiTempo)
-        Return sec
+        Return tick / MidiSong.Division / (1000000 / MidiTempo)
     End Function
 
     Private Function getTickFromSecond(ByVal tme As Double) As Long
         ' This is the inverse of getSecondFromMidiTick, so keep both formulas in step. Example:
         ' Division 480, MidiTempo 500000 and 0.5 s give 480 ticks.
-        Dim tick As Long = CLng(1000000 * MidiSong.Division * tme / MidiTempo)
-        Return tick
+        Return 1000000 * MidiSong.Division * tme / MidiTempo
     End Function
 
     ' Return the ultrastar pitch for a given time. Returns -1 for no data.
@@ -229,8 +225,8 @@ Partial Public Class MainForm
             Dim bin As Integer = 0
             Dim whichFreq As Integer = 0
             ' BASS_DATA_FFT8192 fills 4096 magnitudes.
-            Bass.BASS_ChannelGetData(RecordingChannel, FFT, CType(BASSData.BASS_DATA_FFT8192, Integer))
-            For i = 0 To CInt(FFT.Length / 2 - 1)
+            Bass.BASS_ChannelGetData(RecordingChannel, FFT, BASSData.BASS_DATA_FFT8192)
+            For i = 0 To FFT.Length \ 2 - 1
                 whichFreq = FrequencyTable(i)
 
                 ' Bins below VOCAL_LOW_FREQ are zeroed. The first bin above VOCAL_HIGH_FREQ ends
@@ -709,7 +705,7 @@ Partial Public Class MainForm
         ' Takes the screen X, minus the form's left edge, a fixed 3 and the control's left, over
         ' the control's width. Example: form at 100, control at 20, width 400, mouse at 323 gives
         ' (323-100-3-20)/400 = 0.5, the middle of the song.
-        relX = CDbl(here.X - Me.Location().X - 3 - SongProgress.Location().X) / CDbl(SongProgress.Width)
+        relX = (here.X - Me.Location().X - 3 - SongProgress.Location().X) / SongProgress.Width
 
         ' A left click seeks; any other button toggles pause and play.
         If e.Button = Windows.Forms.MouseButtons.Left Then
