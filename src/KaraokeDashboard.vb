@@ -13,7 +13,7 @@ Public Class KaraokeDashboard
 
 
     Private Sub KaraokeDashboard_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        songList.Focus()
+        SongList.Focus()
     End Sub
 
     Private Sub KaraokeDashboard_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
@@ -61,20 +61,20 @@ Public Class KaraokeDashboard
         ' The starting layout must be captured before the first resize call, which scales from it.
         OriginalWidth = Me.Width
         OriginalHeight = Me.Height
-        locations = New List(Of Point)
-        sizes = New List(Of Size)
-        For Each c As Control In Me.controls
-            locations.Add(c.Location)
-            sizes.Add(c.Size)
+        Locations = New List(Of Point)
+        Sizes = New List(Of Size)
+        For Each c As Control In Me.Controls
+            Locations.Add(c.Location)
+            Sizes.Add(c.Size)
         Next
 
         KaraokeDashboard_Resize(sender, e)
 
-        importSongs(MainForm.songsDirectory)
+        ImportSongs(MainForm.SongsDirectory)
     End Sub
 
     Public Sub ImportSongs(ByVal dir As String)
-        KaraokeSongs.clear
+        KaraokeSongs.Clear()
 
         If Not IO.Directory.Exists(dir) Then Return
         ' Searches every subfolder. Each .txt file is read as a song.
@@ -93,14 +93,14 @@ Public Class KaraokeDashboard
                 ' length, and the value is not trimmed.
                 If line.ToLower.StartsWith("#title:") Then ks.SongName = line.Substring(7)
                 If line.ToLower.StartsWith("#mp3:") Then
-                    ks.musicFile = directory & "/" & line.Substring(5)
+                    ks.MusicFile = directory & "/" & line.Substring(5)
                     ' A song is listed only when its #mp3 file exists. Tags after this line still
                     ' fill the same object. Each such #mp3 line adds the song again.
                     If IO.File.Exists(ks.MusicFile) Then KaraokeSongs.Add(ks)
                 End If
                 If line.ToLower.StartsWith("#artist:") Then ks.Artist = line.Substring(8)
                 If line.ToLower.StartsWith("#cover:") Then ks.CoverFile = directory & "/" & line.Substring(7)
-                If line.ToLower.StartsWith("#video:") Then ks.movie = directory & "/" & line.Substring(7)
+                If line.ToLower.StartsWith("#video:") Then ks.Movie = directory & "/" & line.Substring(7)
             Next
         Next
 
@@ -146,9 +146,9 @@ Public Class KaraokeDashboard
         If k IsNot Nothing AndAlso IO.File.Exists(k.CoverFile) Then
             Try
                 ' An unreadable image clears the picture rather than interrupting browsing.
-                coverPicture.Image = Image.FromFile(k.CoverFile)
+                CoverPicture.Image = Image.FromFile(k.CoverFile)
             Catch ex As Exception
-                coverPicture.Image = Nothing
+                CoverPicture.Image = Nothing
             End Try
         Else
             CoverPicture.Image = Nothing
@@ -173,13 +173,13 @@ Public Class KaraokeDashboard
 
     Private Sub PlaySongButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PlaySongButton.Click
 
-        Dim ks As KaraokeSong = songlist.SelectedItem
+        Dim ks As KaraokeSong = SongList.SelectedItem
         If ks Is Nothing Then Return
 
-        MainForm.PitchTXTfile = ks.TxtFile
+        MainForm.pitchTXTfile = ks.TxtFile
 
         ' SungSong is set only when the song actually started, so a later score is tied to it.
-        If Karaoke.StartKaraoke(ks.musicFile, ks.txtFile) Then
+        If Karaoke.StartKaraoke(ks.MusicFile, ks.TxtFile) Then
             Karaoke.SungSong = ks
         Else
             Karaoke.SungSong = Nothing
@@ -202,7 +202,7 @@ Public Class KaraokeDashboard
         ' Check for higher than current scores only:
         Dim higherScoreThanCurrent As Boolean = False
         For Each hs As HighScore In song.HighScores
-            If score > hs.score Then
+            If score > hs.Score Then
                 higherScoreThanCurrent = True
             End If
         Next
@@ -211,8 +211,8 @@ Public Class KaraokeDashboard
         If higherScoreThanCurrent OrElse song.HighScores.Count < 5 Then
             Dim newHS As New HighScore
             newHS.Name = InputBox("You have earned a high score! Please enter your name:", "High Score!", "Player1")
-            newHS.score = score
-            song.highscores.Add(newHS)
+            newHS.Score = score
+            song.HighScores.Add(newHS)
             song.saveScores()
             Return True
         End If

@@ -16,7 +16,7 @@ Public Class KaraokeSong
     ''' <summary>
     ''' This text is what the song list shows, sorts by and filters on.
     ''' </summary>
-    Public Overrides Function toString() As String
+    Public Overrides Function ToString() As String
         Return Artist & " - " & SongName
     End Function
 
@@ -31,10 +31,10 @@ Public Class KaraokeSong
         ' Each line is the name and the score separated by a backtick, such as "Ann`900".
         Dim lines() As String = IO.File.ReadAllLines(HighScoreFile)
         For Each line As String In lines
-            Dim tokens() As String = line.Split("`".toCharArray)
+            Dim tokens() As String = line.Split("`".ToCharArray)
             Dim hs As New HighScore
-            hs.name = tokens(0)
-            hs.score = val(tokens(1))
+            hs.Name = tokens(0)
+            hs.Score = Val(tokens(1))
             HighScores.Add(hs)
         Next
 
@@ -52,9 +52,9 @@ Public Class KaraokeSong
        
         Dim f As New IO.StreamWriter(HighScoreFile, False)
         For Each hs As HighScore In HighScores
-            f.WriteLine(hs.name & "`" & hs.score.ToString)
+            f.WriteLine(hs.Name & "`" & hs.Score.ToString)
         Next
-        f.close()
+        f.Close()
     End Function
 
     Private Sub updateScores(ByRef list As ListBox)
@@ -80,9 +80,9 @@ Public Class HighScore
             Return 0
         End If
 
-        If obj.Score > score Then
+        If obj.Score > Score Then
             Return 1
-        ElseIf obj.Score < score Then
+        ElseIf obj.Score < Score Then
            Return -1
         End If
 

@@ -1,5 +1,5 @@
-Imports System.io
-Imports System.threading
+Imports System.IO
+Imports System.Threading
 Imports SdlDotNet.Media
 Imports System.ComponentModel
 Imports System.Drawing.Imaging
