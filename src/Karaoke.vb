@@ -390,16 +390,16 @@ Module Karaoke
     Public Sub DrawSheet(ByVal time As Double, ByVal total_height As Integer, ByVal total_width As Integer)
         'Draw the sheet music
 
-        Dim timered As Double = total_height * 0.65
+        Dim sheetTop As Double = total_height * 0.65
         ' The sheet sits 5% in from the left, spans 90% of the width, starts 65% down and is a
         ' quarter of the height tall, split into 12 lanes.
-        Dim timegreen As Double = total_width * 0.05
-        Dim timewidth As Double = total_width * 0.9
-        Dim timeheight As Double = total_height * 0.25
+        Dim sheetLeft As Double = total_width * 0.05
+        Dim sheetWidth As Double = total_width * 0.9
+        Dim sheetHeight As Double = total_height * 0.25
 
-        Dim noteheight As Double = timeheight / 12
+        Dim noteheight As Double = sheetHeight / 12
         Dim lineWidth As Double = noteheight / 2
-        Dim meridianx As Double = timegreen + timewidth * (0.1)
+        Dim meridianx As Double = sheetLeft + sheetWidth * (0.1)
 
         'make background image or movie
         If Not MovieSurface Is Nothing Then
@@ -439,26 +439,26 @@ Module Karaoke
         'draw actual life bar
         drawBox(Screen, lbColor, Screen.Width / 2 - 350, 2, LifeBar, 18, True)
 
-        drawBox(Screen, Color.FromArgb(192, 255, 255, 255), timegreen, timered, timewidth, Screen.Height - timered - 13, True)
+        drawBox(Screen, Color.FromArgb(192, 255, 255, 255), sheetLeft, sheetTop, sheetWidth, Screen.Height - sheetTop - 13, True)
         Dim percent As Double = 100 * MainForm.Player.controls.currentPosition / MainForm.Player.currentMedia.duration
 
         ' Duration is 0 or unknown before the media loads, which makes the ratio NaN or infinite,
         ' so the percent is not drawn then.
         If Not Double.IsNaN(percent) AndAlso Not Double.IsInfinity(percent) Then
-            Screen.Blit(fnt.Render(percent.ToString("0.#") & "%", Color.DarkBlue, True), New Point(timegreen, timered + timeheight + 2))
+            Screen.Blit(fnt.Render(percent.ToString("0.#") & "%", Color.DarkBlue, True), New Point(sheetLeft, sheetTop + sheetHeight + 2))
         End If
 
         'draw sheet lines
         For i As Integer = 0 To 11
-            drawLine(Screen, Color.DarkGray, timegreen, timered + i * noteheight + lineWidth, timegreen + timewidth, timered + i * noteheight + lineWidth)
+            drawLine(Screen, Color.DarkGray, sheetLeft, sheetTop + i * noteheight + lineWidth, sheetLeft + sheetWidth, sheetTop + i * noteheight + lineWidth)
         Next
 
         'draw notes onto line
         For Each checkNote As KNote In AllNotes
             ' At 1280 width the sheet starts at x=64 and is 1152 wide, with the meridian at 179.2.
             ' The screen spans from 0.4608 s before the current time to 4.608 s after that start.
-            Dim screenBeginTime As Double = time - pixelsToTime(meridianx - timegreen, timewidth)
-            Dim screenEndTime As Double = screenBeginTime + pixelsToTime(timewidth, timewidth)
+            Dim screenBeginTime As Double = time - pixelsToTime(meridianx - sheetLeft, sheetWidth)
+            Dim screenEndTime As Double = screenBeginTime + pixelsToTime(sheetWidth, sheetWidth)
 
             ' Notes that ended before the left edge are collected and removed after the loop,
             ' because the list can't change while it is enumerated. Once removed, getSingingNote
@@ -467,26 +467,26 @@ Module Karaoke
                 passedNotes.AddLast(checkNote)
             ElseIf checkNote.EndTime > screenBeginTime AndAlso checkNote.StartTime < screenEndTime Then
                 'draw the note since its on screen
-                Dim xBegin As Double = timeToPixels(checkNote.StartTime - time, timewidth) + meridianx
-                If xBegin < timegreen Then
-                    xBegin = timegreen
+                Dim xBegin As Double = timeToPixels(checkNote.StartTime - time, sheetWidth) + meridianx
+                If xBegin < sheetLeft Then
+                    xBegin = sheetLeft
                 End If
 
-                Dim xEnd As Double = timeToPixels(checkNote.EndTime - time, timewidth) + meridianx
-                If xEnd > timegreen + timewidth Then
-                    xEnd = timegreen + timewidth
+                Dim xEnd As Double = timeToPixels(checkNote.EndTime - time, sheetWidth) + meridianx
+                If xEnd > sheetLeft + sheetWidth Then
+                    xEnd = sheetLeft + sheetWidth
                 End If
 
                 ' Lanes count up from the bottom line, and the box is two lane heights centered on
                 ' it.
-                Dim yPlacement As Double = timered + timeheight - lineWidth - (noteheight * (checkNote.Note - 12 + 3))
+                Dim yPlacement As Double = sheetTop + sheetHeight - lineWidth - (noteheight * (checkNote.Note - 12 + 3))
 
                 noteBrush.Color = checkNote.NoteRectangleColor
                 If checkNote.isFreestyle = False Then
                     drawBox(Screen, checkNote.NoteRectangleColor, xBegin, yPlacement - noteheight, xEnd - xBegin, noteheight * 2, True)
                 Else
                     'draws the separators for freestyle notes
-                    drawBox(Screen, checkNote.NoteRectangleColor, xBegin, timered + (noteheight / 2), xEnd - xBegin, timeheight - noteheight, True)
+                    drawBox(Screen, checkNote.NoteRectangleColor, xBegin, sheetTop + (noteheight / 2), xEnd - xBegin, sheetHeight - noteheight, True)
                 End If
                 Screen.Blit(smfnt.Render(checkNote.Lyric, NOTE_LYRIC_COLOR, True), New Point(xBegin, yPlacement - (noteheight / 2)))
             Else
@@ -505,7 +505,7 @@ Module Karaoke
         Dim showLine As Integer = startDisplayLyric
         Dim lines As Integer = 0
         Dim startX As Integer = meridianx
-        Dim startY As Integer = timered + timeheight + 2
+        Dim startY As Integer = sheetTop + sheetHeight + 2
 
         Dim curSingNote As KNote = getSingingNote(time)
         Dim totalMaxScore As Integer = 0
@@ -596,15 +596,15 @@ Module Karaoke
             fbSurface.Alpha = CurrentFeedbackTmr
             fbSurface.AlphaBlending = True
 
-            Screen.Blit(fbSurface, New Point(meridianx, timered - fnt.Height + (CurrentFeedbackTmr - 255) / 2))
+            Screen.Blit(fbSurface, New Point(meridianx, sheetTop - fnt.Height + (CurrentFeedbackTmr - 255) / 2))
 
             CurrentFeedbackTmr -= 1
         End If
 
         'draw the lines through the notes and tracking note
-        drawBox(Screen, Drawing.Color.Black, timegreen, timered, timewidth, timeheight, False) 'the line for the WHOLE thing, not just the middle lane
+        drawBox(Screen, Drawing.Color.Black, sheetLeft, sheetTop, sheetWidth, sheetHeight, False) 'the line for the WHOLE thing, not just the middle lane
 
-        drawLine(Screen, Drawing.Color.Black, meridianx, timered, meridianx, timered + timeheight) 'the line for the moving note
+        drawLine(Screen, Drawing.Color.Black, meridianx, sheetTop, meridianx, sheetTop + sheetHeight) 'the line for the moving note
 
         'draw current note index (data in memory, not visual)
         Dim beginSingingNote As Double = -1
@@ -617,12 +617,12 @@ Module Karaoke
         Dim singNotePitch As Integer = singingNote - 12 + 3 'This is the pitch that the user is singing
         If singVolume > Val(MainForm.RecThresh.Text) / 100 Then
             Dim triangles(2) As Drawing.Point
-            triangles(0).X = meridianx - timewidth * 0.05
-            triangles(0).Y = timered + timeheight - lineWidth - (singNotePitch * noteheight) - noteheight
-            triangles(1).X = meridianx - timewidth * 0.05
-            triangles(1).Y = timered + timeheight - lineWidth - (singNotePitch * noteheight) + noteheight
+            triangles(0).X = meridianx - sheetWidth * 0.05
+            triangles(0).Y = sheetTop + sheetHeight - lineWidth - (singNotePitch * noteheight) - noteheight
+            triangles(1).X = meridianx - sheetWidth * 0.05
+            triangles(1).Y = sheetTop + sheetHeight - lineWidth - (singNotePitch * noteheight) + noteheight
             triangles(2).X = meridianx
-            triangles(2).Y = timered + timeheight - lineWidth - (singNotePitch * noteheight)
+            triangles(2).Y = sheetTop + sheetHeight - lineWidth - (singNotePitch * noteheight)
 
             Dim shape As New Triangle(triangles(0), triangles(1), triangles(2))
             Dim clr As Color = Drawing.Color.DarkGray
@@ -665,11 +665,11 @@ Module Karaoke
         drawVisuals(time, singVolume, singingNote) 'middle visual part of karaoke
 
         'Draw the score on the chart
-        Dim smstartX As Integer = timegreen + timewidth - fnt.SizeText("9999").Width - 1
+        Dim smstartX As Integer = sheetLeft + sheetWidth - fnt.SizeText("9999").Width - 1
         ' Shown on a 1000 scale, where 1000 is MaxScore.
         Dim scoreString As String = (1000 * KaraokeScore / MaxScore).ToString("0")
-        drawBox(Screen, Drawing.Color.FromArgb(128, 255, 255, 255), smstartX, timered - fnt.Height - 3, timegreen + timewidth - smstartX - 1, fnt.Height + 3, True)
-        Screen.Blit(fnt.Render(scoreString, Color.Black, True), New Point(smstartX, timered - fnt.Height - 2))
+        drawBox(Screen, Drawing.Color.FromArgb(128, 255, 255, 255), smstartX, sheetTop - fnt.Height - 3, sheetLeft + sheetWidth - smstartX - 1, fnt.Height + 3, True)
+        Screen.Blit(fnt.Render(scoreString, Color.Black, True), New Point(smstartX, sheetTop - fnt.Height - 2))
 
         'Draw the score in the top corner
         Dim pscolor As Color = Drawing.Color.Green
@@ -720,7 +720,7 @@ Module Karaoke
     End Sub
 
     Public Function StartKaraoke(ByVal songFile As String, ByVal txtFile As String) As Boolean ' as boolean is True if it works and is False if it doesn't
-        'Nullify previous stuff (do it here so I dont have to do 2 steering kernel calculations of screen.width/height)
+        'Nullify previous stuff (do it here so I dont have to do 2 calculations of screen.width/height)
 
         'Stop playing in the upper class
         SdlDotNet.Audio.Mixer.Close()
@@ -790,7 +790,7 @@ Module Karaoke
         CurrentFeedback = ""
         CurrentFeedbackTmr = 0
 
-        'set to Steering kernal
+        'set to the microphone
         MainForm.PitchMethod.SelectedIndex = 1
 
         LifeBar = 350

@@ -31,15 +31,15 @@ Partial Public Class MainForm
 
         MyTracks = MidiSong.GetTracks
 
-        MidiTrack = MyTracks(TrackList.SelectedIndex)
+        SelectedTrack = MyTracks(TrackList.SelectedIndex)
 
         'clear current instructions
         InstrumentList.Items.Clear()
         InstrumentList.Text = ""
-        CurrentTrack = MidiTrack.Events
+        CurrentTrack = SelectedTrack.Events
 
         'Read through selected track and add any used instruments to the combobox
-        For i = 0 To MidiTrack.Events.Count - 1
+        For i = 0 To SelectedTrack.Events.Count - 1
 
             ' This depends on the event's tab-separated ToString text, where field 3 is the
             ' program name. The same text is matched against InstrumentList.Text to pick the vocal
@@ -72,8 +72,8 @@ Partial Public Class MainForm
 
         'Set vocalChannel to Selected Instrument
         'We don't care about the drums, etc
-        CurrentTrack = MidiTrack.Events
-        For i = 0 To MidiTrack.Events.Count - 1
+        CurrentTrack = SelectedTrack.Events
+        For i = 0 To SelectedTrack.Events.Count - 1
 
             ' Summed before filtering, so totalTime counts dropped events too and stays an
             ' absolute tick.
@@ -257,7 +257,7 @@ Partial Public Class MainForm
 
         ' A one-track sequence with the song's Division, so the copied DeltaTimes keep their
         ' length.
-        Dim MidiSequence As MidiSequence = New MidiSequence(0, MidiSong.Division)
+        Dim vocalSequence As MidiSequence = New MidiSequence(0, MidiSong.Division)
 
         Dim vocalTrack As MidiTrack = New MidiTrack()
         For i As Integer = 0 To vocalEvents.Count - 1
@@ -271,10 +271,10 @@ Partial Public Class MainForm
         endTrack.DeltaTime = getTickFromSecond(0.5)
 
         ' Write the MIDI file
-        MidiSequence.AddTrack(vocalTrack)
+        vocalSequence.AddTrack(vocalTrack)
         ' Detaches the player from tempMIDI before the file is overwritten.
         Player.URL = ""
-        MidiSequence.Save(tempMIDI)
+        vocalSequence.Save(tempMIDI)
 
     End Sub
 

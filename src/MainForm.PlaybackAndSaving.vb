@@ -242,31 +242,31 @@ Partial Public Class MainForm
             Return
         End If
 
-        Dim OutSMFile As IO.StreamWriter
+        Dim OutTxtFile As IO.StreamWriter
         Dim SongName As String = IO.Path.GetFileNameWithoutExtension(SongFile)
 
         Dim songFolder As String = SongsDirectory & "/SongEasy Songs/" & SongName
-        Dim targetSMFile As String = songFolder & "/" & SongName & ".txt"
+        Dim targetTxtFile As String = songFolder & "/" & SongName & ".txt"
 
 
         Try
             IO.Directory.CreateDirectory(songFolder)
             ' Any existing file is overwritten, not appended to.
-            OutSMFile = New IO.StreamWriter(targetSMFile, False)
+            OutTxtFile = New IO.StreamWriter(targetTxtFile, False)
         Catch ex As Exception
             MsgBox("Could not save to '" & songFolder & "', make sure you have the correct permissions.")
             Return
         End Try
 
 
-        OutSMFile.WriteLine("#TITLE:" & SongName)
-        OutSMFile.WriteLine("#ARTIST:" & SongName)
-        OutSMFile.WriteLine("#LANGUAGE:English")
-        OutSMFile.WriteLine("#MP3:" & IO.Path.GetFileName(SongFile))
+        OutTxtFile.WriteLine("#TITLE:" & SongName)
+        OutTxtFile.WriteLine("#ARTIST:" & SongName)
+        OutTxtFile.WriteLine("#LANGUAGE:English")
+        OutTxtFile.WriteLine("#MP3:" & IO.Path.GetFileName(SongFile))
 
         If IO.File.Exists(CoverPic.Text) Then
 
-            OutSMFile.WriteLine("#COVER:" & IO.Path.GetFileName(CoverPic.Text))
+            OutTxtFile.WriteLine("#COVER:" & IO.Path.GetFileName(CoverPic.Text))
             Try
                 CopySongFile(CoverPic.Text, songFolder)
             Catch ex As Exception
@@ -275,7 +275,7 @@ Partial Public Class MainForm
 
         If IO.File.Exists(BackgroundPic.Text) Then
 
-            OutSMFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundPic.Text))
+            OutTxtFile.WriteLine("#BACKGROUND:" & IO.Path.GetFileName(BackgroundPic.Text))
             Try
                 CopySongFile(BackgroundPic.Text, songFolder)
             Catch ex As Exception
@@ -284,9 +284,9 @@ Partial Public Class MainForm
 
         If IO.File.Exists(BackgroundVid.Text) Then
 
-            OutSMFile.WriteLine("#VIDEO:" & IO.Path.GetFileName(BackgroundVid.Text))
+            OutTxtFile.WriteLine("#VIDEO:" & IO.Path.GetFileName(BackgroundVid.Text))
             ' Val turns a gap that is not a number into 0.
-            OutSMFile.WriteLine("#VIDEOGAP:" & Val(VideoGap.Text).ToString)
+            OutTxtFile.WriteLine("#VIDEOGAP:" & Val(VideoGap.Text).ToString)
             Try
                 CopySongFile(BackgroundVid.Text, songFolder)
             Catch ex As Exception
@@ -295,23 +295,23 @@ Partial Public Class MainForm
 
         ' The BPM is written doubled and with a comma as the decimal mark, e.g. 60.25 becomes
         ' "120,5".
-        OutSMFile.WriteLine("#BPM:" & (Val(BPM.Text) * 2).ToString.Replace(".", ",") & "")
+        OutTxtFile.WriteLine("#BPM:" & (Val(BPM.Text) * 2).ToString.Replace(".", ",") & "")
         ' The gap is written in milliseconds, e.g. a first beat of 1.234 s gives 1234.
-        OutSMFile.WriteLine("#GAP:" & Math.Round(Val(firstBeat.Text) * 1000).ToString)
+        OutTxtFile.WriteLine("#GAP:" & Math.Round(Val(firstBeat.Text) * 1000).ToString)
 
-        OutSMFile.Write(OutputBox.Text)
+        OutTxtFile.Write(OutputBox.Text)
 
         If currentPage = 0 Then
 
-            OutSMFile.WriteLine("- 999999999")
-            OutSMFile.WriteLine(": 0 0 0  ")
+            OutTxtFile.WriteLine("- 999999999")
+            OutTxtFile.WriteLine(": 0 0 0  ")
 
         End If
 
         ' "E" closes the song, so it has to come after every note and page line.
-        OutSMFile.Write("E")
+        OutTxtFile.Write("E")
 
-        OutSMFile.Close()
+        OutTxtFile.Close()
 
         Try
             ' The asterisk (*) wildcard isn't working using CopyDirectory
@@ -738,7 +738,7 @@ Partial Public Class MainForm
     End Sub
 
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PickMIDIButton.Click
+    Private Sub PickMIDIButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PickMIDIButton.Click
 
         FindMIDI.InitialDirectory = IO.Path.GetDirectoryName(MIDIDir)
 
@@ -753,7 +753,7 @@ Partial Public Class MainForm
                 MidiStatus.Text = "MIDI loaded: " & MidiSong.NumberOfTracks.ToString & " tracks."
                 TrackList.Items.Clear()
                 TrackList.Text = ""
-                MidiTrack = Nothing
+                SelectedTrack = Nothing
                 InstrumentList.Items.Clear()
                 InstrumentList.Text = ""
 
@@ -792,12 +792,12 @@ Partial Public Class MainForm
 
     Private Sub PlayTrack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PlayTrack.Click
 
-        If MidiTrack Is Nothing OrElse MidiTrack.Events.Count = 0 Then Exit Sub
+        If SelectedTrack Is Nothing OrElse SelectedTrack.Events.Count = 0 Then Exit Sub
 
         
         ' A single-track sequence keeps the song's division so the tick timing stays the same.
         Dim TempSequence As New Toub.Sound.Midi.MidiSequence(0, MidiSong.Division)
-        TempSequence.AddTrack(MidiTrack)
+        TempSequence.AddTrack(SelectedTrack)
 
         Dim MidiLocation As String = Application.StartupPath & "/track.mid"
 

@@ -245,7 +245,7 @@ Partial Public Class MainForm
     ''' The array has twelve entries, indices 0 to 11.
     ''' </summary>
     Private midiFileName As String
-    Private MidiTrack As Toub.Sound.Midi.MidiTrack
+    Private SelectedTrack As Toub.Sound.Midi.MidiTrack
     Private vocalEvents As Toub.Sound.Midi.MidiEventCollection
 
     ''' <summary>
