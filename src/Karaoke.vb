@@ -138,7 +138,7 @@ Module Karaoke
         Dim Lines() As String = IO.File.ReadAllLines(txtFile)
 
         'Load the BPM and Gap settings (if there)
-        Dim LoadBpmGap As Boolean = MainForm.LoadBPMGapFromLines(Lines)
+        Dim relativeSongs As Boolean = MainForm.LoadBPMGapFromLines(Lines)
 
         Dim curPageTimeOffset As Integer = 0 'the time that must be added at the end of the current line to resync up the rests
 
@@ -161,10 +161,10 @@ Module Karaoke
 
                         AllStaticNotes.Add(newNote)
 
-                        If LoadBpmGap = True Then
+                        If relativeSongs = True Then
                             allWords = line.Replace("-", "").ToLower.Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                             If allWords.Length > 1 Then
-                                ' With BPM/gap loaded, the second number of a "-" line is added to
+                                ' In a relative song, the second number of a "-" line is added to
                                 ' all later start beats. For example, "- 12 20" adds 20.
                                 curPageTimeOffset += Val(allWords(1))
                             End If
@@ -178,7 +178,7 @@ Module Karaoke
                         Dim charLengths As Integer = allWords(0).Length + allWords(1).Length + allWords(2).Length + allWords(3).Length + 4
                         Dim Lyric As String = line.Substring(charLengths)
 
-                        If LoadBpmGap = False Then
+                        If relativeSongs = False Then
                             lastNote = AddNote(allWords(0), allWords(1), allWords(2), allWords(3), Lyric)
                         Else
 

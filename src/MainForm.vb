@@ -240,10 +240,10 @@ Partial Public Class MainForm
     Public Lyrics() As String
 
     'Midi vocals
-    Private notesGathered(11) As Integer
     ''' <summary>
     ''' The array has twelve entries, indices 0 to 11.
     ''' </summary>
+    Private notesGathered(11) As Integer
     Private midiFileName As String
     Private SelectedTrack As Toub.Sound.Midi.MidiTrack
     Private vocalEvents As Toub.Sound.Midi.MidiEventCollection
